@@ -41,6 +41,15 @@ Module drarotixModWord
         vsWord.Save(fichero)
     End Sub
 
+    ''' <summary>
+    ''' Sets the library key of a component; 1 is GemBox.Document.
+    ''' </summary>
+    Public Sub drarotixLicense(componente As Integer)
+        If componente = 1 Then
+            GemBox.Document.ComponentInfo.SetLicense("YOUR-LICENSE-KEY")
+        End If
+    End Sub
+
     Public Sub drarotixWordClose()
         If vsWord Is Nothing Then
             Exit Sub
