@@ -29,6 +29,9 @@ mkdir -p "$appdata/drarotix" "$TEMP"
 temp_link="${TEMP%/}\\sample2.png"
 [ -e "$temp_link" ] || ln -sf "$(basename "$TEMP")/sample2.png" "$temp_link"
 exe=$root/$dir/src/bin/Release/net48/$prog.exe
+# The exe path has no backslash, so GetSoloFile keeps it whole and the About box writes its text
+# to <TEMP>\<whole exe path>_about_drarotix.txt: make that folder.
+mkdir -p "$TEMP$(dirname "$exe")"
 if [ -z "$DISPLAY" ]; then
   exec xvfb-run -a -s "-screen 0 1024x768x24 -noreset" mono "$exe" "$@"
 fi

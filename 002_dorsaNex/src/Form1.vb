@@ -221,7 +221,7 @@ err_cmd:
         linecmd = Command()
         parAr = Split(linecmd, ";")
         tam = UBound(parAr)
-        If tam < 0 Then Return
+        If linecmd.Trim = "" Then Return
 
         cmdTest.Enabled = False
         cmdTest.Visible = False

@@ -3,6 +3,15 @@
 ' Print is a stand-in for the printer. It does no licensing of its own.
 Imports ClosedXML.Excel
 
+''' <summary>
+''' Cell colours have no transparency: only red, green and blue count.
+''' </summary>
+Friend Module Colors
+    Friend Function Opaque(color As Drawing.Color) As XLColor
+        Return XLColor.FromArgb(255, color.R, color.G, color.B)
+    End Function
+End Module
+
 Public NotInheritable Class SpreadsheetInfo
     Public Shared Sub SetLicense(serialKey As String)
     End Sub
@@ -34,10 +43,10 @@ Public Class ExcelFile
         If Path.GetExtension(fileName).ToLower = ".pdf" Then
             PdfText.Write(fileName, CellText())
         Else
-            Using output As New MemoryStream()
-                book.SaveAs(output)
-                File.WriteAllBytes(fileName, output.ToArray())
-            End Using
+            ' ClosedXML reads the stream of the last save again on the next one, so it stays open.
+            Dim output As New MemoryStream()
+            book.SaveAs(output)
+            File.WriteAllBytes(fileName, output.ToArray())
         End If
     End Sub
 
@@ -181,9 +190,13 @@ Public Class CellRange
         Me.range = range
     End Sub
 
+    ''' <summary>
+    ''' A row or column before the range gives a cell with no name.
+    ''' </summary>
     Default Public ReadOnly Property Item(row As Integer, column As Integer) As ExcelCell
         Get
             Dim first = range.RangeAddress.FirstAddress
+            If row < 0 OrElse column < 0 Then Return New ExcelCell(Nothing)
             Return New ExcelCell(range.Worksheet.Cell(first.RowNumber + row, first.ColumnNumber + column))
         End Get
     End Property
@@ -214,7 +227,7 @@ Public Class ExcelCell
 
     Public ReadOnly Property Name As String
         Get
-            Return cell.Address.ToStringRelative()
+            Return If(cell Is Nothing, "", cell.Address.ToStringRelative())
         End Get
     End Property
 
@@ -509,7 +522,7 @@ Public Class ExcelFont
             Return font.FontColor.Color
         End Get
         Set(value As Drawing.Color)
-            font.FontColor = XLColor.FromColor(value)
+            font.FontColor = Opaque(value)
         End Set
     End Property
 
@@ -550,7 +563,7 @@ Public Class FillPattern
 
     Public Sub SetSolid(color As Drawing.Color)
         fill.PatternType = XLFillPatternValues.Solid
-        fill.BackgroundColor = XLColor.FromColor(color)
+        fill.BackgroundColor = Opaque(color)
     End Sub
 End Class
 
@@ -563,7 +576,7 @@ Public Class CellBorders
 
     Public Sub SetBorders(borders As MultipleBorders, color As Drawing.Color, style As LineStyle)
         border.OutsideBorder = LineStyles(style)
-        border.OutsideBorderColor = XLColor.FromColor(color)
+        border.OutsideBorderColor = Opaque(color)
     End Sub
 
     Private Shared ReadOnly LineStyles As XLBorderStyleValues() = {
