@@ -1,7 +1,11 @@
 Imports System.Diagnostics
 
+' The programs share one display and its keyboard: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
-''' Starts a program through start.sh, as the README does, in folders of its own.
+''' Starts a program through start.sh, as the README does, in folders of its own, and answers its
+''' windows with xdotool as a user would.
 ''' </summary>
 Public Class Run
     Public Shared ReadOnly Root As String = FindRoot()
@@ -12,6 +16,8 @@ Public Class Run
     Public ReadOnly Home As String = Path.Combine(Folder, "home")
 
     Public Sub New()
+        Directory.CreateDirectory(Path.Combine(AppData, "drarotix"))
+        Directory.CreateDirectory(Temp)
         Directory.CreateDirectory(Home)
     End Sub
 
@@ -24,30 +30,75 @@ Public Class Run
 
     Public Function Write(name As String, ParamArray lines As String()) As String
         Dim file As String = Path.Combine(Folder, name)
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
         IO.File.WriteAllLines(file, lines)
         Return file
     End Function
 
     ''' <summary>
-    ''' Runs the program on these arguments, each passed whole, and returns its exit code; fails
-    ''' when it does not end by itself within a minute.
+    ''' Starts the program on these arguments, each passed whole.
     ''' </summary>
-    Public Function Start(program As String, ParamArray args As String()) As Integer
-        Const seconds As Integer = 60
+    Public Function Launch(program As String, ParamArray args As String()) As Process
         Dim commandLine As String = String.Join(" ", args.Select(Function(a) "'" & a & "'"))
         Dim psi As New ProcessStartInfo("bash", $"'{Path.Combine(Root, "start.sh")}' {program} {commandLine}") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("appdata") = AppData
         psi.EnvironmentVariables("TEMP") = Temp
         psi.EnvironmentVariables("HOME") = Home
+        Dim p = Process.Start(psi)
+        p.StandardOutput.ReadToEndAsync()
+        p.StandardError.ReadToEndAsync()
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' Waits for the program to end by itself, within a minute, and returns its exit code.
+    ''' </summary>
+    Public Shared Function Ends(p As Process) As Integer
+        If Not p.WaitForExit(60000) Then
+            p.Kill()
+            Assert.Fail("the program did not end by itself")
+        End If
+        Return p.ExitCode
+    End Function
+
+    Public Function Start(program As String, ParamArray args As String()) As Integer
+        Return Ends(Launch(program, args))
+    End Function
+
+    ''' <summary>
+    ''' Waits for a window whose title matches the pattern, then types the keys into it.
+    ''' </summary>
+    Public Shared Sub Keys(title As String, ParamArray keys As String())
+        WaitWindow(title)
+        Xdotool($"key --delay 100 {String.Join(" ", keys)}")
+    End Sub
+
+    ''' <summary>
+    ''' Waits for a window whose title matches the pattern and clicks it at x, y of the window.
+    ''' </summary>
+    Public Shared Sub Click(title As String, x As Integer, y As Integer)
+        Xdotool($"mousemove --window {WaitWindow(title)} {x} {y} click 1")
+    End Sub
+
+    Public Shared Sub Type(title As String, text As String)
+        WaitWindow(title)
+        Xdotool($"type --delay 20 '{text}'")
+    End Sub
+
+    Private Shared Function WaitWindow(title As String) As String
+        Dim window As String = Xdotool($"search --sync --onlyvisible --name '{title}'").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
+        Threading.Thread.Sleep(700)
+        Return window
+    End Function
+
+    Private Shared Function Xdotool(arguments As String) As String
+        Dim psi As New ProcessStartInfo("timeout", "30 xdotool " & arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p = Process.Start(psi)
-            Dim output = p.StandardOutput.ReadToEndAsync()
-            Dim errors = p.StandardError.ReadToEndAsync()
-            If Not p.WaitForExit(seconds * 1000) Then
-                p.Kill()
-                Assert.Fail($"{program} {commandLine} did not end within {seconds}s")
-            End If
-            Return p.ExitCode
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, "xdotool " & arguments)
+            Return output
         End Using
     End Function
 

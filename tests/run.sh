@@ -3,7 +3,7 @@
 # Ends with a line "N passed, N failed" and a non-zero exit when anything fails.
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
-dotnet build "$root/tests/Tests.vbproj" -c Release -nologo -v q
+dotnet build "$root/tests/Tests.vbproj" -c Release -nologo -v q -clp:ErrorsOnly
 packages=${NUGET_PACKAGES:-$HOME/.nuget/packages}
 result=$(mktemp)
 set +e
