@@ -86,9 +86,13 @@ Public Class Run
         Xdotool($"type --delay 20 '{text}'")
     End Sub
 
+    ''' <summary>
+    ''' The pointer goes over the window: with no window manager, the keyboard follows it.
+    ''' </summary>
     Private Shared Function WaitWindow(title As String) As String
         Dim window As String = Xdotool($"search --sync --onlyvisible --name '{title}'").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
         Threading.Thread.Sleep(700)
+        Xdotool($"mousemove --window {window} 20 20")
         Return window
     End Function
 

@@ -838,8 +838,8 @@ err_cmd:
                             If paramX.ToUpper = "*NAMETX" Then
                                 For crtx = 1 To numCrtTx
                                     If crtTx(crtx).ToLower = paramC.Trim.ToLower Then
-                                        paramX = crtTxRow(crtx).ToString
-                                        paramC = crtTxCol(crtx).ToString
+                                        paramX = (crtTxRow(crtx) + 1).ToString
+                                        paramC = (crtTxCol(crtx) + 1).ToString
                                         orMd = "move"
                                     End If
                                 Next
@@ -2302,7 +2302,7 @@ ErrMv:
             Case "negro"
                 rCod = "Black"
             Case "blanco"
-                rCod = "Blank"
+                rCod = "White"
             Case "amarillo"
                 rCod = "Yellow"
             Case "verde"
