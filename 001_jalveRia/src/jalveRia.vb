@@ -912,7 +912,7 @@ Salir:
                             Sl_fileNew = sl_file.Trim
                             lsErr = vsoloParam & " - Save/Print"
 
-                            If Sl_pathNew.ToLower = "*user" Then
+                            If Sl_pathNew.ToLower = "*user\" Then
                                 Sl_pathNew = LsUserDocs
                             End If
                             confnum = InStr(Sl_fileNew, "*")
@@ -1262,7 +1262,7 @@ MalUW:
         CambiaVariable = vlinea
     End Function
 
-    Public Sub CambiaFormato(ByVal op As String, ByVal ffmt As String, ByVal temp As String)
+    Public Sub CambiaFormato(ByVal op As String, ByVal ffmt As String, ByRef temp As String)
 
         ' revisar val("pepito ".. = 10 numero ?
         If Trim(temp) = "" Then Exit Sub
