@@ -29,6 +29,8 @@ mkdir -p "$appdata/drarotix" "$TEMP"
 temp_link="${TEMP%/}\\sample2.png"
 [ -e "$temp_link" ] || ln -sf "$(basename "$TEMP")/sample2.png" "$temp_link"
 exe=$root/$dir/src/bin/Release/net48/$prog.exe
+# The printer-list stand-in (libcups.so.2) lies next to the exe; the printers are those in $PRINTERS.
+export LD_LIBRARY_PATH=$(dirname "$exe")${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 # The exe path has no backslash, so GetSoloFile keeps it whole and the About box writes its text
 # to <TEMP>\<whole exe path>_about_drarotix.txt: make that folder.
 mkdir -p "$TEMP$(dirname "$exe")"

@@ -62,7 +62,7 @@ Module jalveRia
     Public FaxNoche As String
     Public pcName As String
     Public UserName As String
-    Public ModePDF As String
+    Public ModePDF As String = ""
     Public pathPdf As String
     Public OS As String
     Public eMail2 As String
