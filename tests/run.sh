@@ -2,6 +2,8 @@
 # Builds both programs, the stand-ins and the tests, then runs the tests under Xvfb.
 # Ends with a line "N passed, N failed" and a non-zero exit when anything fails.
 set -e
+# The tests call the programs' own routines too, with the same Windows-like paths as start.sh.
+export MONO_IOMAP=all
 root=$(cd "$(dirname "$0")/.." && pwd)
 dotnet build "$root/tests/Tests.vbproj" -c Release -nologo -v q -clp:ErrorsOnly
 packages=${NUGET_PACKAGES:-$HOME/.nuget/packages}
@@ -11,6 +13,8 @@ xvfb-run -a -s "-screen 0 1024x768x24 -noreset" mono "$packages/xunit.runner.con
   "$root/tests/bin/Release/net48/Tests.dll" -noshadow -xml "$result"
 code=$?
 set -e
+# The tests call the programs' own routines too, with the same Windows-like paths as start.sh.
+export MONO_IOMAP=all
 python3 - "$result" <<'PY'
 import sys, xml.etree.ElementTree as ET
 try:

@@ -310,7 +310,7 @@ MalCrScr:
         End If
     End Sub
 
-    Public Sub CambiaVar(ByVal linea As String)
+    Public Sub CambiaVar(ByRef linea As String)
         ' solo tiene match 80 e . doble antes...
         Dim xPos As Integer = InStr(linea, "&&")
         Dim xModo As String
