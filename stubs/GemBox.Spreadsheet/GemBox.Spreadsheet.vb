@@ -101,7 +101,6 @@ End Class
 
 Public Class ExcelWorksheet
     Private ReadOnly sheet As IXLWorksheet
-    Private panesValue As WorksheetPanes
 
     Public ReadOnly Property PrintOptions As ExcelPrintOptions
     Public ReadOnly Property HeadersFooters As SheetHeadersFooters
@@ -118,13 +117,10 @@ Public Class ExcelWorksheet
         Pictures = New ExcelPictureCollection(sheet)
     End Sub
 
-    Public Property Name As String
+    Public ReadOnly Property Name As String
         Get
             Return sheet.Name
         End Get
-        Set(value As String)
-            sheet.Name = value
-        End Set
     End Property
 
     Public ReadOnly Property Cells As CellRange
@@ -141,12 +137,8 @@ Public Class ExcelWorksheet
     ''' <summary>
     ''' Frozen panes keep the rows above and the columns left of the split in view.
     ''' </summary>
-    Public Property Panes As WorksheetPanes
-        Get
-            Return panesValue
-        End Get
+    Public WriteOnly Property Panes As WorksheetPanes
         Set(value As WorksheetPanes)
-            panesValue = value
             If value.State = PanesState.Frozen Then sheet.SheetView.Freeze(value.RowSplit, value.ColumnSplit)
         End Set
     End Property
@@ -165,18 +157,17 @@ Public Enum PanePosition
 End Enum
 
 Public Class WorksheetPanes
-    Public ReadOnly Property State As PanesState
-    Public ReadOnly Property ColumnSplit As Integer
-    Public ReadOnly Property RowSplit As Integer
-    Public ReadOnly Property TopLeftCell As String
-    Public ReadOnly Property ActivePane As PanePosition
+    Friend ReadOnly State As PanesState
+    Friend ReadOnly ColumnSplit As Integer
+    Friend ReadOnly RowSplit As Integer
 
+    ''' <summary>
+    ''' The first visible cell and the active pane are left to the spreadsheet program.
+    ''' </summary>
     Public Sub New(state As PanesState, columnSplit As Integer, rowSplit As Integer, topLeftCell As String, activePane As PanePosition)
         Me.State = state
         Me.ColumnSplit = columnSplit
         Me.RowSplit = rowSplit
-        Me.TopLeftCell = topLeftCell
-        Me.ActivePane = activePane
     End Sub
 End Class
 
@@ -240,18 +231,7 @@ Public Class ExcelCell
     ''' <summary>
     ''' Numbers, text, dates and booleans keep their type; Nothing empties the cell.
     ''' </summary>
-    Public Property Value As Object
-        Get
-            Dim v As XLCellValue = cell.Value
-            Select Case v.Type
-                Case XLDataType.Blank : Return Nothing
-                Case XLDataType.Boolean : Return v.GetBoolean()
-                Case XLDataType.Number : Return v.GetNumber()
-                Case XLDataType.DateTime : Return v.GetDateTime()
-                Case XLDataType.TimeSpan : Return v.GetTimeSpan()
-                Case Else : Return v.ToString()
-            End Select
-        End Get
+    Public WriteOnly Property Value As Object
         Set(value As Object)
             Select Case True
                 Case value Is Nothing : cell.Value = Blank.Value
@@ -445,10 +425,7 @@ Public Class CellStyle
         Me.style = style
     End Sub
 
-    Public Property NumberFormat As String
-        Get
-            Return style.NumberFormat.Format
-        End Get
+    Public WriteOnly Property NumberFormat As String
         Set(value As String)
             style.NumberFormat.Format = value
         End Set
@@ -472,10 +449,7 @@ Public Class CellStyle
         End Get
     End Property
 
-    Public Property HorizontalAlignment As HorizontalAlignmentStyle
-        Get
-            Return CType(Array.IndexOf(Alignments, style.Alignment.Horizontal), HorizontalAlignmentStyle)
-        End Get
+    Public WriteOnly Property HorizontalAlignment As HorizontalAlignmentStyle
         Set(value As HorizontalAlignmentStyle)
             style.Alignment.Horizontal = Alignments(value)
         End Set
@@ -491,7 +465,6 @@ End Class
 ''' </summary>
 Public Class ExcelFont
     Public Const BoldWeight As Integer = 700
-    Private Const NormalWeight As Integer = 400
 
     Private ReadOnly font As IXLFont
 
@@ -499,10 +472,7 @@ Public Class ExcelFont
         Me.font = font
     End Sub
 
-    Public Property Name As String
-        Get
-            Return font.FontName
-        End Get
+    Public WriteOnly Property Name As String
         Set(value As String)
             font.FontName = value
         End Set
@@ -517,39 +487,27 @@ Public Class ExcelFont
         End Set
     End Property
 
-    Public Property Color As Drawing.Color
-        Get
-            Return font.FontColor.Color
-        End Get
+    Public WriteOnly Property Color As Drawing.Color
         Set(value As Drawing.Color)
             font.FontColor = Opaque(value)
         End Set
     End Property
 
-    Public Property Weight As Integer
-        Get
-            Return If(font.Bold, BoldWeight, NormalWeight)
-        End Get
+    Public WriteOnly Property Weight As Integer
         Set(value As Integer)
             font.Bold = value >= BoldWeight
         End Set
     End Property
 
-    Public Property Italic As Boolean
-        Get
-            Return font.Italic
-        End Get
+    Public WriteOnly Property Italic As Boolean
         Set(value As Boolean)
             font.Italic = value
         End Set
     End Property
 
-    Public Property UnderlineStyle As UnderlineStyle
-        Get
-            Return If(font.Underline = XLFontUnderlineValues.None, UnderlineStyle.None, UnderlineStyle.Single)
-        End Get
+    Public WriteOnly Property UnderlineStyle As UnderlineStyle
         Set(value As UnderlineStyle)
-            font.Underline = If(value = UnderlineStyle.None, XLFontUnderlineValues.None, XLFontUnderlineValues.Single)
+            font.Underline = If(value = GemBox.Spreadsheet.UnderlineStyle.None, XLFontUnderlineValues.None, XLFontUnderlineValues.Single)
         End Set
     End Property
 End Class
@@ -603,19 +561,13 @@ Public Class PrintOptions
 
     Public Property NumberOfCopies As Integer = 1
 
-    Public Property Portrait As Boolean
-        Get
-            Return setup.PageOrientation <> XLPageOrientation.Landscape
-        End Get
+    Public WriteOnly Property Portrait As Boolean
         Set(value As Boolean)
             setup.PageOrientation = If(value, XLPageOrientation.Portrait, XLPageOrientation.Landscape)
         End Set
     End Property
 
-    Public Property PaperType As PaperType
-        Get
-            Return CType(Array.IndexOf(PaperSizes, setup.PaperSize), PaperType)
-        End Get
+    Public WriteOnly Property PaperType As PaperType
         Set(value As PaperType)
             setup.PaperSize = PaperSizes(value)
         End Set
@@ -623,37 +575,25 @@ Public Class PrintOptions
 
     Private Shared ReadOnly PaperSizes As XLPaperSize() = {XLPaperSize.LetterPaper, XLPaperSize.LegalPaper, XLPaperSize.A4Paper}
 
-    Public Property LeftMargin As Double
-        Get
-            Return setup.Margins.Left
-        End Get
+    Public WriteOnly Property LeftMargin As Double
         Set(value As Double)
             setup.Margins.Left = value
         End Set
     End Property
 
-    Public Property TopMargin As Double
-        Get
-            Return setup.Margins.Top
-        End Get
+    Public WriteOnly Property TopMargin As Double
         Set(value As Double)
             setup.Margins.Top = value
         End Set
     End Property
 
-    Public Property RightMargin As Double
-        Get
-            Return setup.Margins.Right
-        End Get
+    Public WriteOnly Property RightMargin As Double
         Set(value As Double)
             setup.Margins.Right = value
         End Set
     End Property
 
-    Public Property BottomMargin As Double
-        Get
-            Return setup.Margins.Bottom
-        End Get
+    Public WriteOnly Property BottomMargin As Double
         Set(value As Double)
             setup.Margins.Bottom = value
         End Set
@@ -667,37 +607,25 @@ Public Class ExcelPrintOptions
         MyBase.New(setup)
     End Sub
 
-    Public Property HorizontalCentered As Boolean
-        Get
-            Return setup.CenterHorizontally
-        End Get
+    Public WriteOnly Property HorizontalCentered As Boolean
         Set(value As Boolean)
             setup.CenterHorizontally = value
         End Set
     End Property
 
-    Public Property VerticalCentered As Boolean
-        Get
-            Return setup.CenterVertically
-        End Get
+    Public WriteOnly Property VerticalCentered As Boolean
         Set(value As Boolean)
             setup.CenterVertically = value
         End Set
     End Property
 
-    Public Property PrintBlackWhite As Boolean
-        Get
-            Return setup.BlackAndWhite
-        End Get
+    Public WriteOnly Property PrintBlackWhite As Boolean
         Set(value As Boolean)
             setup.BlackAndWhite = value
         End Set
     End Property
 
-    Public Property PrintGridlines As Boolean
-        Get
-            Return setup.ShowGridlines
-        End Get
+    Public WriteOnly Property PrintGridlines As Boolean
         Set(value As Boolean)
             setup.ShowGridlines = value
         End Set
@@ -706,10 +634,7 @@ Public Class ExcelPrintOptions
     ''' <summary>
     ''' True prints the pages across, row of pages by row of pages.
     ''' </summary>
-    Public Property PrintPagesInRows As Boolean
-        Get
-            Return setup.PageOrder = XLPageOrderValues.OverThenDown
-        End Get
+    Public WriteOnly Property PrintPagesInRows As Boolean
         Set(value As Boolean)
             setup.PageOrder = If(value, XLPageOrderValues.OverThenDown, XLPageOrderValues.DownThenOver)
         End Set
@@ -719,14 +644,11 @@ Public Class ExcelPrintOptions
     ''' Fits the sheet to a number of pages rather than scaling it; one page each way until the
     ''' widths below say otherwise.
     ''' </summary>
-    Public Property FitToPage As Boolean
-        Get
-            Return setup.PagesWide > 0 OrElse setup.PagesTall > 0
-        End Get
+    Public WriteOnly Property FitToPage As Boolean
         Set(value As Boolean)
             If Not value Then
                 setup.Scale = 100
-            ElseIf Not FitToPage Then
+            ElseIf setup.PagesWide = 0 AndAlso setup.PagesTall = 0 Then
                 setup.FitToPages(1, 1)
             End If
         End Set
@@ -735,10 +657,7 @@ Public Class ExcelPrintOptions
     ''' <summary>
     ''' Pages across; 0 means no limit.
     ''' </summary>
-    Public Property FitWorksheetWidthToPages As Integer
-        Get
-            Return setup.PagesWide
-        End Get
+    Public WriteOnly Property FitWorksheetWidthToPages As Integer
         Set(value As Integer)
             setup.FitToPages(value, setup.PagesTall)
         End Set
@@ -747,10 +666,7 @@ Public Class ExcelPrintOptions
     ''' <summary>
     ''' Pages down; 0 means no limit.
     ''' </summary>
-    Public Property FitWorksheetHeightToPages As Integer
-        Get
-            Return setup.PagesTall
-        End Get
+    Public WriteOnly Property FitWorksheetHeightToPages As Integer
         Set(value As Integer)
             setup.FitToPages(setup.PagesWide, value)
         End Set
