@@ -216,9 +216,9 @@ Public Class ApiExcelTests
             "miniexcel-script",
             $"open,,*new,{Run.Win(run.Temp)},types",
             "datatype,d;mN;3;A;F;g;0d;dZ;N<",
-            "moverow,1,1,1.5;1234;2.25;007;3;0.5;5;0;7")
+            "moverow,1,1,1.5;1234;2.25;007;3;0.5;5;0;7",
+            "close")
 
-        run.Write("types.txt", IO.File.ReadAllLines(script).Concat({"close"}).ToArray())
         Assert.Equal(0, run.Start("dorsaNex", Run.Win(script)))
 
         Dim sheet = Book(Path.Combine(run.Temp, "types.xlsx"))
