@@ -67,11 +67,17 @@ Public Class Run
     End Function
 
     ''' <summary>
-    ''' Waits for a window whose title matches the pattern, then types the keys into it.
+    ''' Waits for a window whose title matches the pattern, types the keys into it, and gives it
+    ''' ten seconds to close, so that the next box of the same title is not taken for it.
     ''' </summary>
     Public Shared Sub Keys(title As String, ParamArray keys As String())
-        WaitWindow(title)
+        Dim window As String = WaitWindow(title)
         Xdotool($"key --delay 100 {String.Join(" ", keys)}")
+        For i = 1 To 50
+            Dim open As String = Xdotool($"search --onlyvisible --name '{title}'", False)
+            If open Is Nothing OrElse Not open.Split(CChar(vbLf)).Contains(window) Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
     End Sub
 
     ''' <summary>
@@ -87,22 +93,36 @@ Public Class Run
     End Sub
 
     ''' <summary>
-    ''' The pointer goes over the window: with no window manager, the keyboard follows it.
+    ''' Waits up to a minute for the window; the pointer goes over it: with no window manager, the
+    ''' keyboard follows it. A search that meets a window closing meanwhile fails, and is asked again.
     ''' </summary>
     Private Shared Function WaitWindow(title As String) As String
-        Dim window As String = Xdotool($"search --sync --onlyvisible --name '{title}'").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
+        Dim deadline = Now.AddMinutes(1)
+        Dim found As String = Nothing
+        While found Is Nothing AndAlso Now < deadline
+            Threading.Thread.Sleep(300)
+            found = Xdotool($"search --onlyvisible --name '{title}'", False)
+        End While
+        Assert.True(found IsNot Nothing, "no window " & title)
+        Dim window As String = found.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
         Threading.Thread.Sleep(700)
         Xdotool($"mousemove --window {window} 20 20")
         Return window
     End Function
 
-    Private Shared Function Xdotool(arguments As String) As String
-        Dim psi As New ProcessStartInfo("timeout", "30 xdotool " & arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    ''' <summary>
+    ''' What xdotool printed; when it fails, a failed test, or Nothing where that may happen.
+    ''' </summary>
+    Private Shared Function Xdotool(arguments As String, Optional required As Boolean = True) As String
+        Dim psi As New ProcessStartInfo("timeout", "30 xdotool " & arguments) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Using p = Process.Start(psi)
+            p.StandardError.ReadToEndAsync()
             Dim output As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            Assert.True(p.ExitCode = 0, "xdotool " & arguments)
-            Return output
+            If p.ExitCode = 0 AndAlso (output.Trim() <> "" OrElse required) Then Return output
+            Assert.False(required, "xdotool " & arguments)
+            Return Nothing
         End Using
     End Function
 
