@@ -74,8 +74,7 @@ Public Class Run
         Dim window As String = WaitWindow(title)
         Xdotool($"key --delay 100 {String.Join(" ", keys)}")
         For i = 1 To 50
-            Dim open As String = Xdotool($"search --onlyvisible --name '{title}'", False)
-            If open Is Nothing OrElse Not open.Split(CChar(vbLf)).Contains(window) Then Exit For
+            If Not Visible(title).Contains(window) Then Exit For
             Threading.Thread.Sleep(200)
         Next
     End Sub
@@ -98,16 +97,24 @@ Public Class Run
     ''' </summary>
     Private Shared Function WaitWindow(title As String) As String
         Dim deadline = Now.AddMinutes(1)
-        Dim found As String = Nothing
-        While found Is Nothing AndAlso Now < deadline
+        Dim found As String() = {}
+        While found.Length = 0 AndAlso Now < deadline
             Threading.Thread.Sleep(300)
-            found = Xdotool($"search --onlyvisible --name '{title}'", False)
+            found = Visible(title)
         End While
-        Assert.True(found IsNot Nothing, "no window " & title)
-        Dim window As String = found.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
+        Assert.True(found.Length > 0, "no window " & title)
+        Dim window As String = found.Last()
         Threading.Thread.Sleep(700)
         Xdotool($"mousemove --window {window} 20 20")
         Return window
+    End Function
+
+    ''' <summary>
+    ''' The visible windows whose title matches the pattern; none when the search fails.
+    ''' </summary>
+    Private Shared Function Visible(title As String) As String()
+        Dim found As String = Xdotool($"search --onlyvisible --name '{title}'", False)
+        Return If(found, "").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     ''' <summary>
@@ -120,7 +127,7 @@ Public Class Run
             p.StandardError.ReadToEndAsync()
             Dim output As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            If p.ExitCode = 0 AndAlso (output.Trim() <> "" OrElse required) Then Return output
+            If p.ExitCode = 0 Then Return output
             Assert.False(required, "xdotool " & arguments)
             Return Nothing
         End Using
