@@ -88,7 +88,7 @@ Public Class ApiExcelTests
             "crttx,marca",
             "move,5,1,lejos",
             "move,*NAMETX,marca,aqui",
-            "close")
+            "close, * pdf")
 
         Assert.Equal(0, run.Start("dorsaNex", Run.Win(script)))
 
@@ -100,6 +100,7 @@ Public Class ApiExcelTests
         Assert.Equal("aqui", sheet.Cell("B4").GetString())
         Assert.Equal("lejos", sheet.Cell("A5").GetString())
         Assert.Equal(4, sheet.SheetView.SplitRow)
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(Path.Combine(run.Temp, "xt.pdf")))
     End Sub
 
     <Fact>
@@ -144,7 +145,7 @@ Public Class ApiExcelTests
         Dim run As New Run()
         Dim script = run.Write("print.txt",
             "miniexcel-script",
-            $"open,,*new,{Run.Win(run.Temp)},print",
+            $"open,,*new,{Run.Win(run.Temp)},print.xls",
             "moverow,1,1,impreso;42",
             "print,yes,0,2,laser",
             "close, * pdf")
@@ -153,8 +154,8 @@ Public Class ApiExcelTests
 
         Dim jobs = Directory.GetFiles(Path.Combine(run.Temp, "printed", "default"))
         Assert.Equal(2, jobs.Length)
-        Assert.True(IO.File.Exists(Path.Combine(run.Temp, "print.pdf")))
-        Assert.True(IO.File.Exists(Path.Combine(run.Temp, "print.xlsx")))
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(Path.Combine(run.Temp, "print.pdf")))
+        Assert.True(IO.File.Exists(Path.Combine(run.Temp, "print.xls")))
     End Sub
 
     <Fact>
@@ -278,18 +279,18 @@ Public Class ApiExcelTests
             $"open,,*new,{Run.Win(run.Temp)},totals",
             "colfun,*total,*total",
             "datatype,A;d;d",
-            "moverow,1,1,a;1.5;10",
-            "moverow,2,1,b;2.5;20",
+            "moverow,1,1,a;1234.5;10",
+            "moverow,2,1,b;765.25;20",
             "moverowt,3,1,Sub;0;0",
-            "moverow,4,1,c;5;40",
+            "moverow,4,1,c;100.125;40",
             "moverowg,5,1,Total;0;0",
             "close")
 
         Assert.Equal(0, run.Start("dorsaNex", Run.Win(script)))
 
         Dim sheet = Book(Path.Combine(run.Temp, "totals.xlsx"))
-        Assert.Equal({4.0, 30.0}, {sheet.Cell("B3").GetDouble(), sheet.Cell("C3").GetDouble()})
-        Assert.Equal({9.0, 70.0}, {sheet.Cell("B5").GetDouble(), sheet.Cell("C5").GetDouble()})
+        Assert.Equal({1999.75, 30.0}, {sheet.Cell("B3").GetDouble(), sheet.Cell("C3").GetDouble()})
+        Assert.Equal({2099.875, 70.0}, {sheet.Cell("B5").GetDouble(), sheet.Cell("C5").GetDouble()})
         Assert.True(sheet.Cell("A3").IsEmpty())
         Assert.Equal(XLColor.FromArgb(255, 0, 0, 255), sheet.Cell("B3").Style.Font.FontColor)
     End Sub

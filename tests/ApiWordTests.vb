@@ -218,15 +218,21 @@ Public Class ApiWordTests
         Dim run As New Run()
         UseFolders(run)
         jalveRia.jalveRia.appDir = Run.Win(Path.Combine(run.AppData, "drarotix"))
-        jalveRia.jalveRia.numFld = 2
+        jalveRia.jalveRia.numFld = 3
         jalveRia.jalveRia.AutoSize = 3
         jalveRia.jalveRia.fldName(1) = "nombre" : jalveRia.jalveRia.fldLin1(1) = 1 : jalveRia.jalveRia.fldLin2(1) = 1
         jalveRia.jalveRia.fldPos(1) = 1 : jalveRia.jalveRia.fldOff(1) = 10
         jalveRia.jalveRia.fldName(2) = "pedido" : jalveRia.jalveRia.fldLin1(2) = 2 : jalveRia.jalveRia.fldLin2(2) = 2
         jalveRia.jalveRia.fldPos(2) = 5 : jalveRia.jalveRia.fldOff(2) = 4
+        jalveRia.jalveRia.fldName(3) = "fax0" : jalveRia.jalveRia.fldLin1(3) = 3 : jalveRia.jalveRia.fldLin2(3) = 3
+        jalveRia.jalveRia.fldPos(3) = 5 : jalveRia.jalveRia.fldOff(3) = 20
         jalveRia.jalveRia.CreaScript()
         jalveRia.jalveRia.TrataLinea(1, 1, "Ana       resto", "1")
         jalveRia.jalveRia.TrataLinea(1, 2, "Ped:1107", "1")
+        ' LimpiaFax shows the number in a box of its own before it cleans it.
+        Dim answer = Task.Run(Sub() Run.Keys("^jalveRia$", "Return"))
+        jalveRia.jalveRia.TrataLinea(1, 3, "Fax:91-555.12 34", "1")
+        answer.Wait()
 
         ' Nothing in this part closes the script, so it is read as it stands, and run from a copy.
         Dim lines As String()
@@ -234,7 +240,7 @@ Public Class ApiWordTests
             lines = cat.StandardOutput.ReadToEnd().Split({vbCrLf, vbLf}, StringSplitOptions.None)
         End Using
         Assert.Contains("+STARTM,,,,NOAUTO", lines)
-        Assert.Equal({"New", "Move,nombre,Ana", "Move,pedido,1107", ""}, lines.SkipWhile(Function(l) l <> "New"))
+        Assert.Equal({"New", "Move,nombre,Ana", "Move,pedido,1107", "Move,fax0,91-555-1234", ""}, lines.SkipWhile(Function(l) l <> "New"))
         Dim linea As String = "total &!pedido"
         jalveRia.jalveRia.CambiaVar(linea)
         Assert.Equal("total 1107", linea)
@@ -250,6 +256,10 @@ Public Class ApiWordTests
         Dim run As New Run()
         Dim file = Path.Combine(run.Temp, "nolog.txt")
         jalveRia.jalveRia.noAddLog("uno" & vbLf & "dos", file)
-        Assert.Matches("^\d{4} \d\d:\d\d:\d\d uno - dos$", IO.File.ReadAllText(file))
+        jalveRia.jalveRia.noAddLog("tres", file)
+        Dim lines = IO.File.ReadAllLines(file)
+        Assert.Equal(2, lines.Length)
+        Assert.Matches("^\d{4} \d\d:\d\d:\d\d uno - dos$", lines(0))
+        Assert.Matches("^\d{4} \d\d:\d\d:\d\d tres$", lines(1))
     End Sub
 End Class

@@ -263,7 +263,7 @@ MalMain:
             lsLast = "no existe " & FileLog
         End If
         Using w As StreamWriter = File.AppendText(FileLog)
-            w.Write(DateTime.Now.ToString("ddMM HH:mm:ss") & " " & sLog)
+            w.WriteLine(DateTime.Now.ToString("ddMM HH:mm:ss") & " " & sLog)
             w.Close()
         End Using
     End Sub
@@ -1350,7 +1350,7 @@ MalUW:
         End If
     End Sub
 
-    Public Sub LimpiaFax(ByVal Fax0 As String)
+    Public Sub LimpiaFax(ByRef Fax0 As String)
         ' elimina charter no numericos (+ - /)
         MsgBox("error fax-LF " & Fax0)
         Dim c, f As String : c = ""

@@ -1150,7 +1150,7 @@ err_cmd:
                             If InStr(linecmd, " * pdf", CompareMethod.Text) > 0 Then
                                 Accion = "RF-Close2sPdf " & file2
                                 file3 = Replace(file2, ".xlsx", ".pdf")
-                                If file3 = "" Then
+                                If file3 = file2 Then
                                     file3 = Replace(file2, ".xls", ".pdf")
                                 End If
 
@@ -2181,7 +2181,7 @@ Err_Color:
         ' typed as numbers get a value; the rest of the row is blanked.
         If hayTotales = True And esTotales.Trim <> "" Then
             Dim fColFun As String
-            Dim fT As Long
+            Dim fT As Double
 
             fColFun = colFunciones(wCol)
             If auDec <> "" And InStr(fColFun, "*total") > 0 Then
