@@ -42,6 +42,13 @@ Public Class ApiExcelTests
         Assert.Contains("xlsFile=" & saved, IO.File.ReadAllText(Path.Combine(run.AppData, "drarotix", "coprPDF.ini")))
         Assert.Contains("script: (miniexcel) book.txt (7lin) - file: " & saved, IO.File.ReadAllText(Path.Combine(run.Temp, $"dorsaNex-{Now:yy}.log")))
         Assert.Contains("Rows:2  Cols:2  Cells:9 f:" & saved, IO.File.ReadAllText(Path.Combine(run.Temp, "dorsaNex-end.log")))
+
+        ' Without *new the book is loaded and kept; an untyped value may have a decimal comma.
+        Assert.Equal(0, run.Start("dorsaNex", Run.Win(run.Write("more.txt",
+            "miniexcel-script", $"open,,,{Run.Win(run.Temp)},book", "moverow,4,1,3;12,5", "close"))))
+        sheet = Book(Path.Combine(run.Temp, "book.xlsx"))
+        Assert.Equal("Luis", sheet.Cell("C3").GetString())
+        Assert.Equal(12.5, sheet.Cell("B4").GetDouble())
     End Sub
 
     <Fact>
@@ -277,6 +284,7 @@ Public Class ApiExcelTests
         Dim script = run.Write("totals.txt",
             "miniexcel-script",
             $"open,,*new,{Run.Win(run.Temp)},totals",
+            "style,rojo,,,,<",
             "colfun,*total,*total",
             "datatype,A;d;d",
             "moverow,1,1,a;1234.5;10",
@@ -293,5 +301,30 @@ Public Class ApiExcelTests
         Assert.Equal({2099.875, 70.0}, {sheet.Cell("B5").GetDouble(), sheet.Cell("C5").GetDouble()})
         Assert.True(sheet.Cell("A3").IsEmpty())
         Assert.Equal(XLColor.FromArgb(255, 0, 0, 255), sheet.Cell("B3").Style.Font.FontColor)
+        ' The style in force comes back after a totals row, its size scaled once.
+        Assert.Equal(XLColor.FromArgb(255, 255, 0, 0), sheet.Cell("B4").Style.Font.FontColor)
+        Assert.Equal(8.8, sheet.Cell("B4").Style.Font.FontSize, 1)
+    End Sub
+
+    <Fact>
+    Public Sub ModuleRoutinesSplitFieldsTellTimesPlayNotesAndMakeTheIniFolder()
+        Dim run As New Run()
+        Environment.SetEnvironmentVariable("TEMP", run.Temp)
+        ' The split logs what it does: in this process both programs' logs are one file, held by
+        ' the one that wrote last.
+        jalveRia.My.MyProject.Application.Log.DefaultFileLogWriter.Close()
+        Assert.Equal(3, dorsaNex.drarotixModGen.drarotixSplit("a,'b,c',d"))
+        dorsaNex.My.MyProject.Application.Log.DefaultFileLogWriter.Close()
+        Assert.Equal({"a", "'b" & Chr(130) & "c'", "d"}, dorsaNex.drarotixModGen.drarotixArray)
+        dorsaNex.drarotixModGen.drarotixVsAwk("a;b;c", ";")
+        Assert.Equal(3, dorsaNex.drarotixModGen.vsAwk1_n)
+        Assert.Equal("c", dorsaNex.drarotixModGen.vsAwk1_F(3))
+        Assert.Equal("10 d 1 h 2 m", dorsaNex.drarotixModGen.formatSegundos(10 * 86400 + 3720))
+        Assert.Equal("11 dias, 1 hora, 2 minutos", dorsaNex.drarotixModGen.formatSegundos(11 * 86400 + 3720, False))
+        dorsaNex.drarotixModGen.drarotixBeep("si/10")
+
+        Environment.SetEnvironmentVariable("appdata", Path.Combine(run.Folder, "nuevo"))
+        dorsaNex.drarotixModGen.GetIniFile("apiExcel")
+        Assert.Contains("CrtDate=", IO.File.ReadAllText(Path.Combine(run.Folder, "nuevo", "drarotix", "apiExcel.ini")))
     End Sub
 End Class

@@ -390,6 +390,7 @@ err_cmd:
 
         Dim estiloX As String
         Dim estiloT As String
+        Dim estiloN() As String
         Dim tamF As Integer
         Dim tdAtrib As String
         Dim tipoImp As String
@@ -550,14 +551,15 @@ err_cmd:
                             nose = file2
                         End If
 
-                        ' An existing target is deleted so the save starts fresh. If another
-                        ' program holds it open, the user is first asked to close it.
+                        ' An existing target is deleted so the save starts fresh, unless it is the
+                        ' workbook to load. If another program holds it open, the user is first
+                        ' asked to close it.
                         If ExisteFile(file2) Then
                             If IsFileLocked(file2) = True Then
                                 MsgBox("FICHERO EXCEL BLOQUEADO" & vbLf & file2 & vbLf & vbLf & "cierralo para seguir")
                             End If
                         End If
-                        If ExisteFile(file2) Then
+                        If ExisteFile(file2) And (paramC = "*new" Or ExFile <> "") Then
                             Accion = "RF-DeleteFile " & file2
                             System.IO.File.Delete(file2)
                         End If
@@ -609,7 +611,7 @@ err_cmd:
                         ' @XT scripts freeze the top four rows and others the top three. The lower
                         ' pane is left active.
                         If tipoScript = "@XT" Then
-                            ws.Panes = New WorksheetPanes(PanesState.Frozen, 0, 4, "A7", PanePosition.BottomLeft)
+                            ws.Panes = New WorksheetPanes(PanesState.Frozen, 0, 4, "A5", PanePosition.BottomLeft)
                         Else
                             ws.Panes = New WorksheetPanes(PanesState.Frozen, 0, 3, "A4", PanePosition.BottomLeft)
                         End If
@@ -926,8 +928,11 @@ err_cmd:
                                 ' fewer stops the whole run.
                                 If tamF < 4 Then
                                     ShowError("style total prm num " & orCSV, Accion, "")
+                                    FileClose(1)
                                     Return
                                 End If
+                                ' The style in force is kept, to come back after this row.
+                                estiloN = {coordA1, coordA2, stylecub, bordeTx, fDat}
                                 coordA1 = ColorConNombre(parEst(0))
                                 coordA2 = ColorConNombre(parEst(1))
                                 stylecub = parEst(2)
@@ -1022,6 +1027,9 @@ err_cmd:
                         End If
 
 
+                        If estiloT <> "" Then
+                            coordA1 = estiloN(0) : coordA2 = estiloN(1) : stylecub = estiloN(2) : bordeTx = estiloN(3) : fDat = estiloN(4)
+                        End If
                         estiloT = ""
 
                     Case "datatype", "tipodatos"
@@ -1778,7 +1786,8 @@ cv2_err:
             End If
             Accion = "setBorde"
             If auRg.Trim <> "" Then
-                xlsGbStyleToRange(auRg, wFontName, wFontSize, fontMM, wColor, wColorBG, wBordeColor, wBold, wItalic, auStyle, wBorde, auAling)
+                ' The size is scaled once, below.
+                xlsGbStyleToRange(auRg, wFontName, wFontSize, 0, wColor, wColorBG, wBordeColor, wBold, wItalic, auStyle, wBorde, auAling)
                 With .Cells(auRg).Style
 
                     If tipoScript = "@XT" Then
@@ -2219,13 +2228,13 @@ Err_Color:
 
 no_tipo_datos:
         Accion = "MoveCell-VT"
-        ' Untyped numbers, with or without '.' or ',', are stored through Val. Dates stay as text,
-        ' and any other text gets its *& tokens expanded.
+        ' Untyped numbers, with or without '.' or ',', are stored through Val, a ',' read as the
+        ' decimal point. Dates stay as text, and any other text gets its *& tokens expanded.
         If IsNumeric(wDato) Then
             If InStr(1, wDato, ".") Or InStr(1, wDato, ",") Then
                 fHo = True
                 If wDato <> "" Then
-                    ws.Cells(wRow, wCol).Value = Val(wDato)
+                    ws.Cells(wRow, wCol).Value = Val(Replace(wDato, ",", "."))
                 Else
                     ws.Cells(wRow, wCol).Value = wDato
                 End If

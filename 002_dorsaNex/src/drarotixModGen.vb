@@ -29,7 +29,7 @@ Module drarotixModGen
     Public Function WriteIni(iniFile As String, iniSection As String, iniKey As String, iniValue As String) As Boolean
         Dim ret As Integer
         ret = WritePrivateProfileString(iniSection, iniKey, iniValue, iniFile)
-        Return True
+        Return ret <> 0
     End Function
 
     Public Sub Sleep(milisegundos As Integer)
@@ -64,8 +64,8 @@ Module drarotixModGen
             End If
         End If
         '
-        t = Replace(t, "0 dias,", "")
-        t = Replace(t, "1 dias,", "1 dia,")
+        If days = 0 Then t = Replace(t, "0 dias,", "")
+        If days = 1 Then t = Replace(t, "1 dias,", "1 dia,")
         ' The leading space keeps " 10 horas," or " 20 horas," from matching the zero case.
         t = Replace(t, " 0 horas,", "")
         t = Replace(t, " 0 minutos,", "")
@@ -149,7 +149,7 @@ Module drarotixModGen
             vbLf & "OS:" & vbTab & My.Computer.Info.OSFullName & ",  vers: " & My.Computer.Info.OSVersion & ", plat: " & My.Computer.Info.OSPlatform & ", " &
             vbLf & vbTab & "verst: " & Environment.OSVersion.ToString &
             vbLf & "pc:" & vbTab & My.Computer.Name & ", user:" & Environment.UserName & ", domain:" & Environment.UserDomainName &
-            vbLf & "pc-On: " & vbTab & formatSegundos(Environment.TickCount \ 1000) &
+            vbLf & "pc-On: " & vbTab & formatSegundos((Environment.TickCount And &HFFFFFFFFL) \ 1000) &
             vbLf & "admin:" & vbTab & strIsAdmin &
             vbLf & "64bit:" & vbTab & SiNo(Environment.Is64BitOperatingSystem).ToUpper
         '
@@ -363,8 +363,8 @@ ManageError:
         text3 = Replace(text3, "||", vbLf)
         ' "&pc", in any letter case, is expanded to the user, machine and runtime version. This
         ' applies only in text2 and text3.
-        text2 = Replace(text2, "&pc", " winUser:" & pDevice, , , CompareMethod.Text)
-        text3 = Replace(text3, "&pc", " winUser:" & pDevice, , , CompareMethod.Text)
+        text2 = Replace(text2, "&pc", " " & pDevice, , , CompareMethod.Text)
+        text3 = Replace(text3, "&pc", " " & pDevice, , , CompareMethod.Text)
         titulo = Replace(titulo, "||", vbLf)
 
         esteModulo = "showMsg-1"
@@ -630,7 +630,7 @@ ManageError:
             End If
             ' Frequency is held to 37 to 32766 Hz and duration to 10 to 9000 ms. espera is waited
             ' after every tone, the last included.
-            If f > 0 And f < 37 Then f = 37
+            If f < 37 Then f = 37
             If f > 32766 Then f = 32766
             If b < 10 Then b = 10
             If b > 9000 Then b = 9000
@@ -708,7 +708,7 @@ ManageError:
                     frecu = 440
                 Case "AS", "BB", "LAS", "SIB"
                     frecu = 466
-                Case "B"
+                Case "B", "SI"
                     frecu = 494
             End Select
             If muliplicarFrecu Then frecu = frecu * 2
@@ -860,7 +860,7 @@ ManageError:
                 ' field.
                 drarotixLogAdd("error csv-sep: " & unQuote & " <---- " & cadena)
                 unQuote = Replace(unQuote, separador, Coma)
-                Mid(NuevaCadena, comilla1 + 1, comilla2 - comilla1) = unQuote
+                Mid(NuevaCadena, If(quitarQuotes, comilla1 + 1, comilla1)) = unQuote
                 comilla1 = comilla2
             Else
                 comilla1 = comilla2
@@ -892,10 +892,10 @@ ManageError:
         If cadena = "" Then Exit Sub
         '
         Dim cadena2 As String
-        ' With the default "," separator, the sentinel adds one more element. That gives room to
+        ' The sentinel adds one more element. That gives room to
         ' shift the fields up one slot, so F(1) is the first field and F(0) the whole line. For
         ' example, "a,b" gives n = 2, F(1) "a", F(2) "b".
-        cadena2 = cadena.Trim & ",clavo"
+        cadena2 = cadena.Trim & separador & "clavo"
         vsAwk1_F = Split(cadena2, separador)
         vsAwk1_n = UBound(vsAwk1_F)
         'recolocar cadena original en F(0)
@@ -993,7 +993,10 @@ ManageError:
         If Not psi.UseShellExecute Then
 
             esteModulo2 = "exe2-6c"
+            ' A program with no window has no input to wait for, and says so with an error.
+            On Error Resume Next
             p.WaitForInputIdle()
+            On Error GoTo ManageError
             esteModulo2 = "exe2-7"
             p.WaitForExit()
         End If
@@ -1057,12 +1060,12 @@ ManageError:
             Do
                 Dim fichero As Integer
                 fichero = FreeFile()
-                FileOpen(fichero, fileLog, OpenMode.Append)
                 Dim cad As String
                 If Not IO.File.Exists(fileLog) Then
                     cad = "no existe " & fileLog
                     salida = True
                 End If
+                FileOpen(fichero, fileLog, OpenMode.Append)
                 ' The year is left out of each line because it is already in the default file
                 ' name.
                 ahora = Format(Now, "ddMM HH:mm:ss")
@@ -1150,6 +1153,8 @@ ManageError:
         GetIniFile = ""
         If FileCorto.Trim = "" Then Exit Function
         GetIniFile = AddBarra(Environ("appdata")) & "drarotix\" & FileCorto.Trim & ".ini"
+        ' The profile API does not create folders.
+        IO.Directory.CreateDirectory(GetSoloDir(GetIniFile))
         If Not ExisteFile(GetIniFile) Then WriteIni(GetIniFile, "create", "CrtDate", GetFH)
     End Function
 
