@@ -155,6 +155,13 @@ Public Class ApiWordTests
         Assert.Equal("Estimado/a Luis:", Paragraphs(Path.Combine(messages(0), "luis.docx"))(0))
         Assert.True(IO.File.Exists(Path.Combine(messages(1), "carta.pdf")))
         Assert.Equal({"message.txt"}, Directory.GetFiles(messages(2)).Select(Function(f) Path.GetFileName(f)))
+
+        ' A savepdf without a mode writes its PDF at the print, in place of a printed copy.
+        Assert.Equal(0, run.Start("jalveRia", "*FP=" & Run.Win(run.Write("pdf.txt",
+            $"open,visible,{Run.Win(Carta(run))}", "new", $"savepdf,{Run.Win(run.Folder)},auto.pdf", "print,yes",
+            $"saveas,{Run.Win(run.Folder)},auto.docx", "endapi"))))
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(Path.Combine(run.Folder, "auto.pdf")))
+        Assert.False(Directory.Exists(Path.Combine(run.Temp, "printed", "default")))
     End Sub
 
     <Fact>
@@ -261,5 +268,23 @@ Public Class ApiWordTests
         Assert.Equal(2, lines.Length)
         Assert.Matches("^\d{4} \d\d:\d\d:\d\d uno - dos$", lines(0))
         Assert.Matches("^\d{4} \d\d:\d\d:\d\d tres$", lines(1))
+    End Sub
+
+    <Fact>
+    Public Sub ModuleRoutinesSplitFieldsTellTimesPlayNotesAndMakeTheIniFolder()
+        Dim run As New Run()
+        UseFolders(run)
+        Assert.Equal(3, jalveRia.drarotixModGen.drarotixSplit("a,'b,c',d"))
+        Assert.Equal({"a", "'b" & Chr(130) & "c'", "d"}, jalveRia.drarotixModGen.drarotixArray)
+        jalveRia.drarotixModGen.drarotixVsAwk("a;b;c", ";")
+        Assert.Equal(3, jalveRia.drarotixModGen.vsAwk1_n)
+        Assert.Equal("c", jalveRia.drarotixModGen.vsAwk1_F(3))
+        Assert.Equal("10 d 1 h 2 m", jalveRia.drarotixModGen.formatSegundos(10 * 86400 + 3720))
+        Assert.Equal("11 dias, 1 hora, 2 minutos", jalveRia.drarotixModGen.formatSegundos(11 * 86400 + 3720, False))
+        jalveRia.drarotixModGen.drarotixBeep("si/10")
+
+        Environment.SetEnvironmentVariable("appdata", Path.Combine(run.Folder, "nuevo"))
+        jalveRia.drarotixModGen.GetIniFile("jalveRia")
+        Assert.Contains("CrtDate=", IO.File.ReadAllText(Path.Combine(run.Folder, "nuevo", "drarotix", "jalveRia.ini")))
     End Sub
 End Class

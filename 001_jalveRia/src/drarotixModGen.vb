@@ -39,9 +39,7 @@ Module drarotixModGen
         End If
     End Function
     Public Function WriteIni(ByVal iniFile As String, ByVal iniSection As String, ByVal iniKey As String, ByVal iniValue As String) As Boolean
-        ' Always returns True, since the API result is not checked.
-        WritePrivateProfileString(iniSection, iniKey, iniValue, iniFile)
-        WriteIni = True
+        WriteIni = WritePrivateProfileString(iniSection, iniKey, iniValue, iniFile) <> 0
     End Function
     ''' <summary>
     ''' Blocks the calling thread, so on the UI thread the window stops responding meanwhile.
@@ -79,8 +77,8 @@ Module drarotixModGen
             End If
         End If
 
-        formatSegundos = Replace(formatSegundos, "0 dias,", "")
-        formatSegundos = Replace(formatSegundos, "1 dias,", "1 dia,")
+        If dia = 0 Then formatSegundos = Replace(formatSegundos, "0 dias,", "")
+        If dia = 1 Then formatSegundos = Replace(formatSegundos, "1 dias,", "1 dia,")
         formatSegundos = Replace(formatSegundos, " 0 horas,", "")
         formatSegundos = Replace(formatSegundos, " 0 minutos,", "")
         formatSegundos = Replace(formatSegundos, " 1 minutos,", " 1 minuto,")
@@ -151,7 +149,7 @@ Module drarotixModGen
         & "OS:" & vbTab & My.Computer.Info.OSFullName & ",  vers: " & My.Computer.Info.OSVersion & ", plat: " & My.Computer.Info.OSPlatform & ", " & vbLf _
             & vbTab & "verst: " & Environment.OSVersion.ToString & vbLf _
         & "pc:" & vbTab & My.Computer.Name & ", user:" & Environment.UserName & ", domain:" & Environment.UserDomainName & vbLf _
-        & "pc-On: " & vbTab & formatSegundos(Environment.TickCount \ 1000, True) & vbLf _
+        & "pc-On: " & vbTab & formatSegundos((Environment.TickCount And &HFFFFFFFFL) \ 1000, True) & vbLf _
         & "admin:" & vbTab & esAdm & vbLf _
         & "64bit:" & vbTab & SiNo(Environment.Is64BitOperatingSystem).ToUpper
 
@@ -601,7 +599,7 @@ MyError:
                 duracion = duracion_general
             End If
             ' Frequency is kept within 37..32766 Hz and duration within 10..9000 ms.
-            If frecuencia > 0 And frecuencia < 37 Then frecuencia = 37
+            If frecuencia < 37 Then frecuencia = 37
             If frecuencia > 32766 Then frecuencia = 32766
             If duracion < 10 Then duracion = 10
             If duracion > 9000 Then duracion = 9000
@@ -670,7 +668,7 @@ MyError:
                 Case "GS", "AB", "SOLS", "LAB" : freqNum = 415
                 Case "A", "LA" : freqNum = 440
                 Case "AS", "BB", "LAS", "SIB" : freqNum = 466
-                Case "B" : freqNum = 494
+                Case "B", "SI" : freqNum = 494
                 Case Else : conv = True
             End Select
             ' "A+" gives 880 Hz and "A-" gives 220 Hz.
@@ -800,7 +798,7 @@ MyError:
                 sw = True
                 drarotixLogAdd("error csv-sep: " & t & " <---- " & cadena)
                 t = Replace(t, separador, qq)
-                Mid(cad, i1 + 1, i2 - i1) = t
+                Mid(cad, If(quitarQuotes, i1 + 1, i1)) = t
                 i1 = i2
             Else
                 i1 = i2
@@ -827,10 +825,10 @@ MyError:
         vsAwk1_n = 0 ' no hay parametros
         vsAwk1_F = Nothing
         If cadena <> "" Then
-            ' With the comma separator, ",clavo" adds one slot so the shift below can move every
+            ' The separator and "clavo" add one slot so the shift below can move every
             ' field up by one, and the sentinel itself is overwritten. For example, "a,b" gives
             ' vsAwk1_n 2, F(1) "a" and F(2) "b".
-            vsAwk1_F = Split(cadena.Trim & ",clavo", separador) ' ponemos coma final para añadir el ultimo valor
+            vsAwk1_F = Split(cadena.Trim & separador & "clavo", separador) ' ponemos separador final para añadir el ultimo valor
             vsAwk1_n = UBound(vsAwk1_F)
             For i = vsAwk1_n - 1 To 0 Step -1
                 vsAwk1_F(i + 1) = vsAwk1_F(i)
@@ -911,7 +909,10 @@ MyError:
         awhere = "exe2-6a"
         If psi.UseShellExecute = False Then
             awhere = "exe2-6c"
+            ' A program with no window has no input to wait for, and says so with an error.
+            On Error Resume Next
             p.WaitForInputIdle()
+            On Error GoTo MyError
             awhere = "exe2-7"
             p.WaitForExit()
         End If
@@ -959,11 +960,11 @@ MyError:
 
 loop1:
         Dim fnumero = FreeFile()
-        FileOpen(fnumero, fileLog, OpenMode.Append)
         If Not IO.File.Exists(fileLog) Then
             Dim q = "no existe " & fileLog
             vez2 = True
         End If
+        FileOpen(fnumero, fileLog, OpenMode.Append)
         Dim tiempo As String
         tiempo = Format(Now, "ddMM HH:mm:ss")
         If vez2 Then
@@ -1053,6 +1054,8 @@ loop1:
         ' creation time as CrtDate under [create], and the path is returned either way.
         Dim file As String = AddBarra(Environ("appdata")) & "drarotix\" & FileCorto.Trim & ".ini"
         If Not ExisteFile(file) Then
+            ' The profile API does not create folders.
+            IO.Directory.CreateDirectory(GetSoloDir(file))
             WriteIni(file, "create", "CrtDate", GetFH())
         End If
         Return file

@@ -615,6 +615,7 @@ Salir:
                         ' validar que no existe docbase 
                         drarotixLogAdd("ERROR OPEN (" & lsErr & "):" & p2, "")
                         Call ShowError("ERROR OPEN " & p2, lsErr, "")
+                        FileClose(numFq)
                         Exit Sub
                         ' revisar proceso que controle
                     End If
@@ -636,6 +637,7 @@ Salir:
                         actuacion = "ERROR DOCUM ABIERTO (LOCK): " & vbLf & p2
                         drarotixLogAdd(actuacion, "")
                         MsgBox(actuacion, MsgBoxStyle.Critical)
+                        FileClose(numFq)
                         Exit Sub
                     End If
                     lsErr = "Word-1"
@@ -664,6 +666,7 @@ Salir:
                         actuacion = "ERROR OPENdoc(UW)" & vbLf & p2
                         drarotixLogAdd(actuacion, "")
                         MsgBox(actuacion, MsgBoxStyle.Critical)
+                        FileClose(numFq)
                         Exit Sub
                     End If
                 Case "movemode", "modemove"
@@ -878,13 +881,13 @@ Salir:
                                 nSide = 1
                             End If
 
-                            If ModePDF.ToLower = "directpdf" _
+                            If ModePDF <> "" _
                             Or dPrint.ToLower = "directpdf" Then
                                 nSide = 1
                             End If
                             Dim kn As Integer
                             For kn = 1 To nSide
-                                If ModePDF.ToLower = "directpdf" _
+                                If ModePDF <> "" _
                             Or dPrint.ToLower = "directpdf" Then
                                     If pathPdfAct.Trim = "" Then
                                         pathPdfAct = printVar
@@ -1151,6 +1154,7 @@ MalUW:
         If ls = 4 Then
             Resume Next
         End If
+        If numFq > 0 Then FileClose(numFq)
     End Sub
 
     Public Function GetVirtual(ByVal name As String, ByVal frc As String, ByVal ffmt As String) As String
@@ -1297,7 +1301,7 @@ MalUW:
                     formEXC = "#,##0.00;-#,##0.00"
 
                     If InStr(1, temp, ".") <= 0 Then
-                        numero = Val(Left(temp, Len(temp) - 2) & "." & Right(temp, 2))
+                        numero = Val(Left(temp, Math.Max(Len(temp) - 2, 0)) & "." & Right("00" & temp, 2))
                     End If
 
                 Case "*numsd0", "*nsd0", "pc", "*pc", "*numd0", "*nd0" ' lrz pc nz
@@ -1334,8 +1338,8 @@ MalUW:
                         If decimales > 0 And decimales < 9 Then
                             formEXC = "#,##0." & des & ";-#,##0." & des
                             If InStr(1, temp, ".") <= 0 Then
-                                numero = Val(Left(temp, Len(temp) - decimales) _
-                                          & "." & Right(temp, decimales))
+                                numero = Val(Left(temp, Math.Max(Len(temp) - decimales, 0)) _
+                                          & "." & Right(des & temp, decimales))
                             End If
                         End If
                     End If
