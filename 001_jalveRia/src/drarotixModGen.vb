@@ -290,15 +290,15 @@ MyError:
         Dim cadena As String
 
         cadena = Err().Number.ToString + Chr(10) + Err().Description
-        ' Retry (4) resumes after the failing statement, and Cancel leaves the routine.
+        ' Retry resumes after the failing statement, and Cancel leaves the routine.
         Select Case ShowError(cadena, numerror, New System.Diagnostics.StackFrame().GetMethod().Name)
-            Case 4
+            Case MsgBoxResult.Retry
                 Resume Next
         End Select
     End Sub
     ''' <summary>
-    ''' Returns the MessageBox result as an Integer: 4 for Retry, 2 for Cancel. Callers resume at
-    ''' the next statement when it is 4.
+    ''' Returns the MessageBox result, Retry or Cancel, as an Integer. Callers resume at the next
+    ''' statement on Retry.
     ''' </summary>
     Public Function ShowError(texto As String, Optional referencia As String = "", Optional modo As String = "") As Integer
         On Error GoTo MyError
@@ -330,7 +330,7 @@ MyError:
 
         cadena = Err().Number.ToString & vbLf & Err().Description
         Select Case ShowError(cadena, awhere, New System.Diagnostics.StackFrame().GetMethod().Name)
-            Case 4
+            Case MsgBoxResult.Retry
                 Resume Next
         End Select
 
@@ -467,7 +467,7 @@ MyError:
 
         cadena = Err().Number.ToString & vbLf & Err().Description
         Select Case ShowError(cadena, awhere, New System.Diagnostics.StackFrame().GetMethod().Name)
-            Case 4
+            Case MsgBoxResult.Retry
                 Resume Next
         End Select
 
@@ -928,7 +928,7 @@ MyError:
 
         cadena = Err().Number.ToString & vbLf & Err().Description
         Select Case ShowError(cadena, awhere & vbLf & fileName, New System.Diagnostics.StackFrame().GetMethod().Name)
-            Case 4
+            Case MsgBoxResult.Retry
                 Resume Next
         End Select
     End Function

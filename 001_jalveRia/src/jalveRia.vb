@@ -209,7 +209,7 @@ MalMain:
         lsLog = "ERROR 01m" & Err.Number.ToString & " (" & Err.Description & ")" & vbLf
         Dim ls As Integer
         ls = ShowError(lsLog, lsErr & " ^" & New StackFrame().GetMethod().Name & "^", "")
-        If ls = 4 Then
+        If ls = MsgBoxResult.Retry Then
             Resume Next
         End If
     End Sub
@@ -305,7 +305,7 @@ MalCrScr:
         lsLog = lsLog & vbLf & "num: " & i & "-" & numScript & vbLf
         drarotixLogAdd(lsLog, "")
         ls = MsgBox(lsLog, MsgBoxStyle.Critical + MsgBoxStyle.RetryCancel)
-        If ls = 4 Then
+        If ls = MsgBoxResult.Retry Then
             Resume Next
         End If
     End Sub
@@ -1151,7 +1151,7 @@ MalUW:
         drarotixLogAdd(actuacion, "")
 
         ls = MsgBox(actuacion, MsgBoxStyle.Critical + MsgBoxStyle.RetryCancel)
-        If ls = 4 Then
+        If ls = MsgBoxResult.Retry Then
             Resume Next
         End If
         If numFq > 0 Then FileClose(numFq)
@@ -1435,7 +1435,7 @@ MalSendMail:
         lsLog = Err.Number & vbLf & Err.Description
         Dim lsRes As Integer
         lsRes = ShowError(lsLog, lsErr, New StackFrame().GetMethod().Name)
-        If lsRes = 4 Then
+        If lsRes = MsgBoxResult.Retry Then
             Resume Next
         End If
 

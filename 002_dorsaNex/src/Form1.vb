@@ -185,9 +185,9 @@ Public Class Form1
 err_cmd:
         Dim appErr As String = Err.Number.ToString & "(" & Err.Description & ")"
         Dim Res2 As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        ' A ShowError result of 4 resumes at the statement after the failing one; any other result
+        ' A ShowError result of Retry resumes at the statement after the failing one; any other result
         ' leaves the method.
-        If Res2 = 4 Then
+        If Res2 = MsgBoxResult.Retry Then
             Resume Next
         End If
         Return
@@ -1384,9 +1384,9 @@ sigue:
 err_rf:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        ' A ShowError result of 4 carries on after the failing statement, so one bad line does not
+        ' A ShowError result of Retry carries on after the failing statement, so one bad line does not
         ' stop the script.
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
     End Sub
@@ -1512,7 +1512,7 @@ cv_err:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
 
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
         Return ChgVar
@@ -1548,7 +1548,7 @@ cv_err:
 cv2_err:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then Resume Next
+        If appRes = MsgBoxResult.Retry Then Resume Next
         Return False
 
     End Function
@@ -1865,7 +1865,7 @@ cv2_err:
 ErrGbSt:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
 
@@ -2016,7 +2016,7 @@ ErrGbSt:
 Err_Color:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
 
@@ -2258,7 +2258,7 @@ fin_mvcell:
 ErrMv:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
     End Sub
@@ -2351,7 +2351,7 @@ ErrMv:
 ErrColorNom:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
         Return ColorConNombre
@@ -2407,7 +2407,7 @@ ErrColorNom:
 Err_befClose:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
         Return
@@ -2477,7 +2477,7 @@ Err_befClose:
 ErrCvtCeldaAlfa:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
 
@@ -2532,7 +2532,7 @@ ErrCvtCeldaAlfa:
 ErrGcr:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Accion, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
         Return Nothing
@@ -2675,7 +2675,7 @@ Err_Borde:
         Sec = Accion & vbLf & "BORDER. " & Dato1 & "," & Dato2 & vbLf & "Active: " & Str(AcRow) & "," & Str(AcCol)
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
         Dim appRes As Integer = ShowError(appErr, Sec, New System.Diagnostics.StackFrame().GetMethod().Name)
-        If appRes = 4 Then
+        If appRes = MsgBoxResult.Retry Then
             Resume Next
         End If
 

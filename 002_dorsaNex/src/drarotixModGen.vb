@@ -280,9 +280,9 @@ Module drarotixModGen
 ManageError:
         'muestro error
         ret = ShowError(Err.Number.ToString & vbLf & Err.Description, ref, New StackFrame().GetMethod().Name)
-        ' ShowError returns a DialogResult as Integer, and 4 is Retry. Retry continues after the
-        ' failing statement, while Cancel (2) leaves the method.
-        If ret = 4 Then Resume Next
+        ' ShowError returns a DialogResult as Integer. Retry continues after the failing statement,
+        ' while Cancel leaves the method.
+        If ret = MsgBoxResult.Retry Then Resume Next
     End Sub
 
     ''' <summary>
@@ -329,7 +329,7 @@ ManageError:
         'muestro error
         Dim ret2 As Integer
         ret2 = ShowError(Err.Number.ToString & vbLf & Err.Description, esteModulo, New StackFrame().GetMethod().Name)
-        If ret2 = 4 Then Resume Next
+        If ret2 = MsgBoxResult.Retry Then Resume Next
     End Function
 
     Public Function ShowMsg(text1 As String, Optional text2 As String = "", Optional text3 As String = "", Optional titulo As String = "pnt", Optional icono As String = "i", Optional botones As String = "ok", Optional sonido As Integer = 40) As Integer
@@ -482,7 +482,7 @@ ManageError:
         Dim ret2 As Integer
         errTexto = Err.Number.ToString & vbLf & Err.Description
         ret2 = ShowError(errTexto, esteModulo, New StackFrame().GetMethod().Name)
-        If ret2 = 4 Then Resume Next
+        If ret2 = MsgBoxResult.Retry Then Resume Next
     End Function
 
     ''' <summary>
@@ -1017,7 +1017,7 @@ ManageError:
         'muestro error
         error1 = Err.Number.ToString & vbLf & Err.Description
         ret2 = ShowError(error1, esteModulo2 & vbLf & fileName, New StackFrame().GetMethod().Name)
-        If ret2 = 4 Then Resume Next
+        If ret2 = MsgBoxResult.Retry Then Resume Next
     End Function
 
     ''' <summary>
