@@ -1827,8 +1827,7 @@ cv2_err:
                     If wBold = True Then
                         .Font.Weight = ExcelFont.BoldWeight
                     Else
-                        ' 400 is the normal font weight.
-                        .Font.Weight = 400
+                        .Font.Weight = ExcelFont.NormalWeight
                     End If
 
                     Accion = "GbSt-I"
@@ -1913,7 +1912,7 @@ ErrGbSt:
             If wBold = True Then
                 .Font.Weight = ExcelFont.BoldWeight
             Else
-                .Font.Weight = 400
+                .Font.Weight = ExcelFont.NormalWeight
             End If
 
             Accion = "GbSt-I"

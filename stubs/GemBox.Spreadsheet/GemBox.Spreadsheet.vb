@@ -464,6 +464,7 @@ End Class
 ''' Size is in twentieths of a point; a Weight of BoldWeight or more is bold.
 ''' </summary>
 Public Class ExcelFont
+    Public Const NormalWeight As Integer = 400
     Public Const BoldWeight As Integer = 700
 
     Private ReadOnly font As IXLFont
