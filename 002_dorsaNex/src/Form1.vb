@@ -139,7 +139,7 @@ Public Class Form1
         xlsGbEstilo(filaIn.ToString & ",-1", Color.Blue, Color.LightYellow, 1, Color.Magenta, "C", "")
 
 
-        Accion = "det-" & CStr(filaIn)
+        Accion = "det-" & filaIn
         With ws
             filaIn += 1
             .Cells(filaIn, 1).Value = "12345"
@@ -149,7 +149,7 @@ Public Class Form1
             .Cells(filaIn, 5).Value = 4
 
             filaIn += 1
-            Accion = "det-" & CStr(filaIn)
+            Accion = "det-" & filaIn
             .Cells(filaIn, 1).Value = "1107"
             .Cells(filaIn, 2).Value = "Luis Muestra Demo"
             .Cells(filaIn, 3).Value = 735
@@ -270,7 +270,6 @@ err_cmd:
                 End If
                 If cd1.ShowDialog = DialogResult.Cancel Then
                     fAbre = ""
-                    fAbre = ""
                     ParamTx = ""
                 Else
                     fAbre = cd1.FileName
@@ -373,7 +372,6 @@ err_cmd:
         Dim DatoA() As String
         Dim iA As Integer
         Dim i As Integer
-        Dim iaf As Integer
         Dim colIn As Integer
         Dim icol As Integer
         Dim colIni As Integer
@@ -567,9 +565,6 @@ err_cmd:
                         ' Records the output path in the coprPDF ini under XLS/xlsFile.
                         WritePrivateProfileString("XLS", "xlsFile", file2, coprPDFini)
 
-                        Accion = "RF-xlMG-new " & file2
-                        Accion = "RF-nexf"
-
                         Accion = "RF-NoNew-check"
                         Archivo = ""
                         ' Without *new, the workbook is loaded from the fileinput file, or else
@@ -624,8 +619,6 @@ err_cmd:
                         ' Keeps everything after the first comma, commas included, as the
                         ' fixed-column record that ChgVar reads.
                         sysVar = Mid(linecmd, InStr(linecmd, ",") + 1)
-                        For iaf = 1 To tam
-                        Next
 
                     Case "image", "imagen", "img", "logo"
                         paramX = paramX.Trim
@@ -1168,9 +1161,6 @@ err_cmd:
 
 
                             Accion = "RF-Close2em " & file2
-                            If paramC.Trim <> "" Then
-                                paramC = paramC
-                            End If
                             Accion = "RF-Close2dd " & file2
 
                         End If
@@ -1422,7 +1412,6 @@ err_rf:
     ''' string is returned as it stands.
     ''' </summary>
     Public Function ChgVar(ByVal cadena As String) As String
-        Dim RTNSTRING As String
         Dim Accion As String
         Dim pos As Integer
         Dim ARGVAR As String = ""
@@ -1432,7 +1421,6 @@ err_rf:
         On Error GoTo cv_err
 
         Accion = "chgvar-0"
-        RTNSTRING = cadena 'Devolvemos la cadena con las variables cambiadas.
         ChgVar = cadena
 
         pos = 1
@@ -1502,11 +1490,7 @@ err_rf:
             cadena = Mid(cadena, 1, pos - 1) & ARGVAR & Mid(cadena, pos + Len(xName))
 
         End While
-        If cadena <> RTNSTRING Then
-            Return cadena
-        Else
-            Return RTNSTRING
-        End If
+        Return cadena
 
 cv_err:
         Dim appErr As String = Err.Number.ToString & vbLf & Err.Description
@@ -1591,8 +1575,6 @@ cv2_err:
         Dim fontMM As Integer = 0
         Dim msgAtr As String = ""
         Dim auAttr As String = ""
-        Dim auFont As String = ""
-        Dim auNo As UInteger
         Dim wBold As Boolean
         Dim wItalic As Boolean
         Dim nFont As Integer
@@ -1604,7 +1586,6 @@ cv2_err:
         ' 11-12 are the font colour number and 13-14 the background number. '-' is filler and "--"
         ' means none; colour numbers go through xlColor.
         If tipoScript = "@XT" Then
-            auFont = wFont & fontLinea & font_xt1 & font_xt2
             wAtributos = Mid(font_xt1, 8, 3)
             wAtributos = Replace(wAtributos, "-", "")
 
@@ -1672,10 +1653,6 @@ cv2_err:
 
             Next
             Accion = "GbSt-Font"
-            If tipoScript = "@XT" Then
-                auFont = wFont
-            End If
-
             If wFont.Trim <> "" Then
                 Dim arFont() As String
                 Dim cFont As String
@@ -1790,10 +1767,6 @@ cv2_err:
                 xlsGbStyleToRange(auRg, wFontName, wFontSize, 0, wColor, wColorBG, wBordeColor, wBold, wItalic, auStyle, wBorde, auAling)
                 With .Cells(auRg).Style
 
-                    If tipoScript = "@XT" Then
-                        auFont = wFont
-                    End If
-
                     If wFontName <> "" Then
                         Accion = "GbSt-FontNS"
                         .Font.Name = wFontName
@@ -1805,8 +1778,7 @@ cv2_err:
                     End If
                     Accion = "GbSt-FontSize<>"
                     If fontMM <> 0 Then
-                        auNo = .Font.Size
-                        .Font.Size = auNo * fontMM / 100
+                        .Font.Size = .Font.Size * fontMM / 100
                     End If
 
                     Accion = "GbSt-Col1"
@@ -1815,7 +1787,6 @@ cv2_err:
                     End If
 
                     Accion = "GbSt-Col1bg"
-                    auFont = wColorBG.ToArgb.ToString
                     ' An empty colour has ARGB 0 and leaves the fill untouched.
                     If wColorBG <> Nothing And wColorBG.ToArgb <> 0 Then
                         'Puede producir problemas de lentitud.
@@ -1876,61 +1847,47 @@ ErrGbSt:
     ''' "C".
     ''' </summary>
     Public Sub xlsGbStyleToRange(xRange As String, wFontName As String, wFontSize As Integer, fontMM As Integer, wColor As System.Drawing.Color, wColorBG As System.Drawing.Color, wBordeColor As System.Drawing.Color, wBold As Boolean, wItalic As Boolean, wUnderline As Integer, wBorde As Integer, wAlign As Integer)
-
-        Dim Accion As String
         Dim gRG As GemBox.Spreadsheet.CellRange = GetCellRange(ws, xRange)
-        Dim fnroX As Object
 
         With gRG.Style
 
             If wFontName <> "" Then
-                Accion = "GbSt-FontNS"
                 .Font.Name = wFontName
                 If wFontSize > 0 And wFontSize < 100 Then .Font.Size = wFontSize * 20
             End If
 
-            Accion = "GbSt-FontSize<>"
-            If fontMM <> Nothing Then
-                fnroX = .Font.Size
-                .Font.Size = (fnroX * fontMM / 100)
+            If fontMM <> 0 Then
+                .Font.Size = .Font.Size * fontMM / 100
             End If
 
-            Accion = "GbSt-Col1"
             If wColor <> Nothing Then
                 .Font.Color = wColor
             End If
 
-            Accion = "GbSt-Col1bg"
-            nose = wColorBG.ToArgb.ToString
             If wColorBG <> Nothing And wColorBG.ToArgb <> 0 Then
                 'Puede producir problemas de lentitud.
                 .FillPattern.SetSolid(wColorBG)
             End If
 
 
-            Accion = "GbSt-B"
             If wBold = True Then
                 .Font.Weight = ExcelFont.BoldWeight
             Else
                 .Font.Weight = ExcelFont.NormalWeight
             End If
 
-            Accion = "GbSt-I"
             .Font.Italic = wItalic
 
-            Accion = "GbSt-U"
-            If wUnderline <> Nothing Then
+            If wUnderline <> 0 Then
                 .Font.UnderlineStyle = UnderlineStyle.Single
             Else
                 .Font.UnderlineStyle = UnderlineStyle.None
             End If
 
-            Accion = "GbSt-Borde"
             If wBorde >= 0 Then
                 .Borders.SetBorders(MultipleBorders.Outside, wBordeColor, wBorde)
             End If
 
-            Accion = "GbSt-AL"
             .HorizontalAlignment = wAlign
 
         End With
@@ -2033,7 +1990,6 @@ Err_Color:
         Dim Accion As String
         Dim formatoStr As String
         Dim forValor As String
-        Dim valor As String
         Dim auDec As String
         Dim auZ As Boolean
         Dim fHo As Boolean = False
@@ -2069,7 +2025,6 @@ Err_Color:
         auDec = ""
         fHo = False
         auZ = False
-        valor = ""
         auY1e = 0
 
         '    d6	dd-MM-yy	Fecha corta	12-03-17
@@ -2136,11 +2091,7 @@ Err_Color:
             formato = "0"
             If auDec > "0" Then
                 formato = drarotixModGen.GetString(CType(Val(auDec), Integer), formato)
-                If auZ = True Then
-                    formato = "0." & formato
-                Else
-                    formato = "0." & formato
-                End If
+                formato = "0." & formato
             End If
             If forValor = "m" Then formato = "#,##" & formato
             If fHo = True Then formato = Replace(formato, "0", "#")
@@ -2176,12 +2127,7 @@ Err_Color:
         If auDec <> "" Then
             ws.Cells(wRow, wCol).Value = Val(wDato)
         Else
-            If IsDate(valor) Then
-                ws.Cells(wRow, wCol).Value = wDato
-            Else
-                ws.Cells(wRow, wCol).Value = wDato
-
-            End If
+            ws.Cells(wRow, wCol).Value = wDato
         End If
 
         ' On a totals row, moverowt writes the column's subtotal and then clears it. moverowg
@@ -2198,7 +2144,7 @@ Err_Color:
                 Else
                     fT = totales(wCol)
                 End If
-                ws.Cells(wRow, wCol).SetValue(CDbl(fT))
+                ws.Cells(wRow, wCol).SetValue(fT)
                 totales(wCol) = 0
             Else
                 ws.Cells(wRow, wCol).SetValue("")
@@ -2272,7 +2218,6 @@ ErrMv:
         Dim resColor As String
         Dim rCod As String
 
-        Dim rCol As String
         Dim auColor1 As Integer
 
 
@@ -2288,7 +2233,6 @@ ErrMv:
             Return rCod
         End If
 
-        rCol = rCod
         Dim fa As Integer = InStr(rCod, "+")
         Dim fc As Integer = InStr(rCod, "-")
 
@@ -2341,9 +2285,6 @@ ErrMv:
             resColor = resColor.Substring(2)
         End If
         resColor = "&H" & resColor
-
-        Accion = "ccN-3"
-        Accion = "ccN-4"
 
         Return resColor
 
@@ -2421,8 +2362,6 @@ Err_befClose:
         Dim Accion As String
         Dim Regreso As String = ""
         Dim nCelda As String = Row.ToString & "," & Col.ToString
-        Dim auRow As Integer
-        Dim auCol As Integer
         Dim vuelta As String
         Dim auSubr As Integer
         Dim nAscii As Integer
@@ -2430,10 +2369,8 @@ Err_befClose:
 
         On Error GoTo ErrCvtCeldaAlfa
         Accion = "CvtCellAlf-1a-" & nCelda
-        auRow = Row
-        auCol = Col
         Accion = "CvtCellAlf-1b-" & nCelda
-        vuelta = ws.Cells(auRow, auCol).Name
+        vuelta = ws.Cells(Row, Col).Name
         If vuelta <> "" Then
             Return vuelta
         End If
@@ -2468,9 +2405,7 @@ Err_befClose:
             coAlf = "B" & coAlf
         End If
         Regreso = coAlf & Trim(Str(Row))
-
-        CvtCeldaAlfa = Regreso
-        Return CvtCeldaAlfa
+        Return Regreso
 
 
 ErrCvtCeldaAlfa:
@@ -2489,12 +2424,8 @@ ErrCvtCeldaAlfa:
     ''' column letters: 2 gives "C2", then "C".
     ''' </summary>
     Public Function CvtColAlfa(Col As Integer) As String
-        Dim Regreso As String = ""
-        Dim branco As String
-        branco = CvtCeldaAlfa(1, Col)
-        branco = GetLeft(branco, Len(branco) - 1)
-        Regreso = branco
-        CvtColAlfa = Regreso
+        Dim celda As String = CvtCeldaAlfa(1, Col)
+        Return GetLeft(celda, Len(celda) - 1)
     End Function
 
     ''' <summary>
@@ -2575,10 +2506,7 @@ ErrGcr:
             rangeRow2 = rangeRow1 + h - 1
         End If
 
-        Dim Aling As Integer = 0
         Dim Colr As Integer = 0
-        Dim columna As Integer = 0
-        Dim fila As Integer = 0
 
         Accion = ""
         ' fijamos el color
@@ -2628,7 +2556,6 @@ ErrGcr:
             RowBorde = 1
         End If
 
-        Dim RowCell As Integer = 0
         Select Case Val(GrosBorde)
             Case 2
                 Select Case RowBorde
@@ -2659,12 +2586,7 @@ ErrGcr:
         Dim gRG As GemBox.Spreadsheet.CellRange = GetCellRange(ws, celRange)
 
         With gRG.Style
-            If GetRight(tipo, 1) = "a" Then
-                .Borders.SetBorders(MultipleBorders.Outside, xlColor(Colr.ToString.Trim), RowBorde)
-            Else
-                .Borders.SetBorders(MultipleBorders.Outside, xlColor(Colr.ToString.Trim), RowBorde)
-            End If
-
+            .Borders.SetBorders(MultipleBorders.Outside, xlColor(Colr.ToString), RowBorde)
         End With
 
         Return
