@@ -71,7 +71,7 @@ Public Class Form1
     Dim fontLinea As String = ""
     Dim font_xt1 As String = ""
     Dim font_xt2 As String = ""
-    Dim nose As String
+    Dim notaDebug As String
     Dim splAutoSize As String
     Dim numCrtTx As Integer = 0
     ''' <summary>
@@ -479,7 +479,7 @@ err_cmd:
                     ' Anything else on the first line means the file is not a script, and the run
                     ' stops.
                     If paramO <> "+startm" And paramO <> "miniexcel-script" Then
-                        nose = linecmd
+                        notaDebug = linecmd
                         ShowError("script file type/contet ERROR" & vbLf & File & vbLf & vbLf & "line1: " & linecmd, Accion, "")
                         FileClose(1)
                         Return
@@ -534,7 +534,7 @@ err_cmd:
                         End Select
 
                         If tipoScript = "@XT" Then
-                            nose = filebase & File
+                            notaDebug = filebase & File
                         End If
                         ' The default name is the script name plus a GetFH stamp. A name without
                         ' an .xls or .xlsx extension gets .xlsx appended.
@@ -546,7 +546,7 @@ err_cmd:
                         file2 = AddBarra(paramN) & paramF
                         file2 = ChgVar(file2)
                         If tipoScript = "@XT" Then
-                            nose = file2
+                            notaDebug = file2
                         End If
 
                         ' An existing target is deleted so the save starts fresh, unless it is the
@@ -707,7 +707,7 @@ err_cmd:
                         If tipoScript = "@XT" Then
                             font_xt1 = paramX ' font1
                             font_xt2 = paramC 'rango
-                            If Mid(paramX, 13, 2).Trim <> "" Then nose = fila.ToString
+                            If Mid(paramX, 13, 2).Trim <> "" Then notaDebug = fila.ToString
                             xlsGbEstilo(fila.ToString & "," & col.ToString, Nothing, Nothing, 0, Nothing, "", linecmd)
                         Else
                             font_xt1 = ""
@@ -806,7 +806,7 @@ err_cmd:
                             ' values. "move,2,1,a,b,c" becomes "move,2,1,a;b;c" and is handled as
                             ' a row, whereas move1 keeps "a,b,c" as one value.
                             If tam > 3 Then
-                                nose = "cvt a moverrow " & tam.ToString
+                                notaDebug = "cvt a moverrow " & tam.ToString
                                 fa = 0
                                 ca = 0
                                 fc = 0
@@ -1315,7 +1315,7 @@ err_cmd:
                     Case "calculate"
 
                     Case "+endm"
-                        nose = "joder ahora no se si hay close parece que no hace el save ????"
+                        notaDebug = "joder ahora no se si hay close parece que no hace el save ????"
                     Case Else
                         ' Unknown commands are logged and counted. With General xlDebug=Y, the
                         ' count is offered at the end.
@@ -1955,8 +1955,8 @@ ErrGbSt:
                 Case Else
                     Accion = "xlColor-1"
                     xlColor = Color.FromArgb(QBColor(nCol))
-                    nose = colorX & " = " & xlColor.Name & ", know:" & xlColor.IsKnownColor & ", named:" & xlColor.IsNamedColor & ", rgb:" & xlColor.R & " " & xlColor.G & " " & xlColor.B & ", str:" & xlColor.ToString
-                    WriteIni(apiExcelIni, "color-cvt", colorX, nose)
+                    notaDebug = colorX & " = " & xlColor.Name & ", know:" & xlColor.IsKnownColor & ", named:" & xlColor.IsNamedColor & ", rgb:" & xlColor.R & " " & xlColor.G & " " & xlColor.B & ", str:" & xlColor.ToString
+                    WriteIni(apiExcelIni, "color-cvt", colorX, notaDebug)
                     Return xlColor
             End Select
         End If
@@ -2477,8 +2477,8 @@ ErrGcr:
     ''' </summary>
     Private Sub CambiaBorde(ByVal tipo As String, ByVal Dato1 As String, ByVal Dato2 As String, ByVal AcRow As Integer, ByVal AcCol As Integer)
         On Error GoTo Err_Borde
-        Dim TipoLinea As String = GetLeft(Dato1, 3)
-        Dim color As String = Mid(Dato1, 4, 1)
+        Dim ColorBorde As String = GetLeft(Dato1, 3)
+        Dim TipoLinea As String = Mid(Dato1, 4, 1)
         Dim GrosBorde As String = Mid(Dato1, 5, 1)
         Dim rangeCol1, rangeCol2 As String
         rangeCol1 = ""
@@ -2510,7 +2510,7 @@ ErrGcr:
 
         Accion = ""
         ' fijamos el color
-        Select Case UCase(TipoLinea)
+        Select Case UCase(ColorBorde)
             Case "BLK", "NEG"
                 Colr = 0
             Case "GRN", "VER"
@@ -2527,45 +2527,45 @@ ErrGcr:
                 Colr = 7
         End Select
 
-        If GetLeft(TipoLinea, 1) = "-" Then
+        If GetLeft(ColorBorde, 1) = "-" Then
             Dim ColEx As String = Mid(Dato1, 2, 2)
             If ColEx >= "00" And ColEx <= "15" Then
                 Colr = CType(Val(ColEx), Integer)
             End If
         End If
 
-        Dim RowBorde As Integer = 1
+        Dim EstiloBorde As Integer = 1
         ' Style chars 1-4 map to line style values 1, 2, 5 and 6, and anything else uses 1.
         ' Thickness 2 turns 1 into 3 and 2 or 5 into 8, and thickness 7 forces 6.
-        If Val(color) > 0 And Val(color) <= 4 Then
-            Select Case Val(color)
+        If Val(TipoLinea) > 0 And Val(TipoLinea) <= 4 Then
+            Select Case Val(TipoLinea)
                 Case 0
-                    RowBorde = 0
+                    EstiloBorde = 0
                 Case 1
-                    RowBorde = 1
+                    EstiloBorde = 1
                 Case 2
-                    RowBorde = 2
+                    EstiloBorde = 2
                 Case 3
-                    RowBorde = 5
+                    EstiloBorde = 5
                 Case 4
-                    RowBorde = 6
+                    EstiloBorde = 6
                 Case Else
-                    RowBorde = CType(Val(color), Integer)
+                    EstiloBorde = CType(Val(TipoLinea), Integer)
             End Select
         Else
-            RowBorde = 1
+            EstiloBorde = 1
         End If
 
         Select Case Val(GrosBorde)
             Case 2
-                Select Case RowBorde
+                Select Case EstiloBorde
                     Case 0, 1
-                        RowBorde = 3
+                        EstiloBorde = 3
                     Case 2, 5
-                        RowBorde = 8
+                        EstiloBorde = 8
                 End Select
             Case 7
-                RowBorde = 6
+                EstiloBorde = 6
         End Select
         Dim fa As Integer 'inicio ref base 0, columna inicial
         Dim fc As Integer
@@ -2586,7 +2586,7 @@ ErrGcr:
         Dim gRG As GemBox.Spreadsheet.CellRange = GetCellRange(ws, celRange)
 
         With gRG.Style
-            .Borders.SetBorders(MultipleBorders.Outside, xlColor(Colr.ToString), RowBorde)
+            .Borders.SetBorders(MultipleBorders.Outside, xlColor(Colr.ToString), EstiloBorde)
         End With
 
         Return
