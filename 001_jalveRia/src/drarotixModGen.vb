@@ -117,7 +117,7 @@ Module drarotixModGen
     ''' overwritten each time, and opens it in Notepad.
     ''' </summary>
     Public Sub AcercaDe(ByRef frm As Form, Optional adicional As String = "", Optional url As String = "www.ejemplo.example")
-        Dim dataInfo As String, dataInfo2 As String
+        Dim dataInfo As String
         Dim version As String, fhmodif As Date
         Dim msg2 As String = vbLf & vbTab & "(puedes copiar esta info con Control+C o pinchar boton 'Si')"
 
@@ -136,7 +136,6 @@ Module drarotixModGen
             fhmodif = Nothing
         End If
         Dim esAdm = SiNo(My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator)).ToUpper()
-        Dim stp = AppDomain.CurrentDomain.BaseDirectory
 
         dataInfo = "pName:" & vbTab & Application.ProductName & vbLf _
             & "exe:" & vbTab & exeFile2 & "  Version " & Application.ProductVersion & ", " & version _
@@ -164,8 +163,8 @@ Module drarotixModGen
             dataInfo = Replace(dataInfo, msg2, "")
             Dim lineas() As String = Split(dataInfo, vbLf)
 
-            Dim iFil As Integer, iNumFile As Integer
-            Dim i As Integer, Ln As Integer, nomFileTemp As String
+            Dim iNumFile As Integer
+            Dim nomFileTemp As String
 
             iNumFile = FreeFile()
             nomFileTemp = AddBarra(Environ("temp")) & exeFile2 & "_about_drarotix.txt"
@@ -181,10 +180,6 @@ Module drarotixModGen
             Sleep(3000)
 
         End If
-
-        Dim xx = My.Settings.Properties.ToString()
-
-        Dim vers = Environment.Version.ToString & ", " & Environment.OSVersion.Version.ToString & ", " & Environment.ProcessorCount.ToString
     End Sub
 
     Public Function GetFH(Optional modo As String = "") As String
@@ -527,7 +522,7 @@ MyError:
         If x > 0 Then
             ' x is the 1-based position of the dot, so Substring(x) is the text after it, without
             ' the dot. "Informe.DOCX" gives "docx".
-            Return fichero.Substring(x + 0).ToLower
+            Return fichero.Substring(x).ToLower
         Else
             Return ""
         End If
@@ -776,7 +771,6 @@ MyError:
     Public Function drarotixSplit(cadena As String, Optional separador As String = ",", Optional quitarQuotes As Boolean = False) As Integer
         Dim q As String = Chr(39) ' '
         Dim qq As String = Chr(130)
-        Dim sw As Boolean = False
         Dim i1 As Integer, i2 As Integer, ps As Integer
         Dim t As String
         Dim cad As String = cadena
@@ -795,7 +789,6 @@ MyError:
             End If
             ps = InStr(t, separador)
             If ps > 0 Then
-                sw = True
                 drarotixLogAdd("error csv-sep: " & t & " <---- " & cadena)
                 t = Replace(t, separador, qq)
                 Mid(cad, If(quitarQuotes, i1 + 1, i1)) = t
@@ -806,16 +799,7 @@ MyError:
 
         End While
         drarotixArray = Split(cad, separador)
-        Dim cat = drarotixArray.Length
-        If sw Then
-            For i As Integer = 1 To cat
-                Dim p = InStr(drarotixArray(i - 1), qq)
-                If p > 0 Then
-                    qq = qq
-                End If
-            Next
-        End If
-        Return cat
+        Return drarotixArray.Length
     End Function
     ''' <summary>
     ''' Fills the shared vsAwk1_F the way awk does: index 0 holds the whole cadena and indexes 1 to
@@ -889,8 +873,6 @@ MyError:
         On Error GoTo MyError
         Dim awhere As String = "exe2-0"
         Dim start As Date = Now
-        awhere = "exe2-b1"
-
         awhere = "exe2-1"
         infoLabel.Text = "wait " & titulo & "..."
         awhere = "exe2-2"
@@ -905,7 +887,6 @@ MyError:
         awhere = "exe2-5"
         Dim p As System.Diagnostics.Process
         p = System.Diagnostics.Process.Start(psi)
-        awhere = "exe2-6"
         awhere = "exe2-6a"
         If psi.UseShellExecute = False Then
             awhere = "exe2-6c"
@@ -961,7 +942,6 @@ MyError:
 loop1:
         Dim fnumero = FreeFile()
         If Not IO.File.Exists(fileLog) Then
-            Dim q = "no existe " & fileLog
             vez2 = True
         End If
         FileOpen(fnumero, fileLog, OpenMode.Append)

@@ -134,9 +134,6 @@ Module drarotixModGen
         isAdmin = My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator)
         '
         Dim strIsAdmin As String = SiNo(isAdmin).ToUpper
-        Dim basedir As String = AppDomain.CurrentDomain.BaseDirectory
-        '
-        Dim strIP As String = "(err)"
 
         ' MB here means 1,000,000 bytes. The uptime comes from Environment.TickCount in whole
         ' seconds.
@@ -179,9 +176,6 @@ Module drarotixModGen
             Shell("notepad.exe " & wfile, AppWinStyle.NormalFocus)
             Sleep(3000)
         End If
-
-        Dim puenteado As String = My.Settings.Properties.ToString
-        puenteado = Environment.Version.ToString & ", " & Environment.OSVersion.Version.ToString & ", " & Environment.ProcessorCount.ToString
     End Sub
 
     Public Function GetFH(Optional modo As String = "") As String
@@ -548,12 +542,10 @@ ManageError:
     ''' gives "txt".
     ''' </summary>
     Public Function GetSoloExt(ByVal fichero As String) As String
-        Dim ext As String
         fichero = fichero.Trim
         Dim pos As Integer = InStrRev(fichero, ".")
         If pos > 0 Then
-            ext = fichero.Substring(pos + 0).ToLower
-            Return ext
+            Return fichero.Substring(pos).ToLower
         Else
             Return ""
         End If
@@ -727,9 +719,7 @@ ManageError:
 
     Public Function GetFile(wfile As String) As String
         'leer archivo y salir'
-        Dim dato As String
-        dato = FileIO.FileSystem.ReadAllText(wfile)
-        Return dato
+        Return FileIO.FileSystem.ReadAllText(wfile)
     End Function
 
     ''' <summary>
@@ -788,19 +778,19 @@ ManageError:
     ''' Returns the whole string when it is shorter than longitud. Nothing gives "".
     ''' </summary>
     Public Function GetLeft(cadena As String, longitud As Integer) As String
-        Dim xx As Integer
+        Dim largo As Integer
         If Len(cadena) = 0 Then Return ""
-        xx = cadena.Length
-        If xx = 0 Then Return ""
-        If xx >= longitud Then Return cadena.Substring(0, longitud)
+        largo = cadena.Length
+        If largo = 0 Then Return ""
+        If largo >= longitud Then Return cadena.Substring(0, longitud)
         Return cadena
     End Function
 
     Public Function GetRight(cadena As String, longitud As Integer) As String
-        Dim xx As Integer
-        xx = cadena.Length
-        If xx = 0 Then Return ""
-        If xx >= longitud Then Return cadena.Substring(xx - longitud, longitud)
+        Dim largo As Integer
+        largo = cadena.Length
+        If largo = 0 Then Return ""
+        If largo >= longitud Then Return cadena.Substring(largo - longitud, longitud)
         Return cadena
     End Function
 
@@ -829,7 +819,6 @@ ManageError:
         Dim comilla1 As Integer
         Dim comilla2 As Integer
         Dim comas As Integer
-        Dim quote As Boolean = False
         '
         Dim NuevaCadena As String
         Dim unQuote As String
@@ -855,7 +844,6 @@ ManageError:
             End If
             comas = InStr(unQuote, separador)
             If comas > 0 Then
-                quote = True
                 ' Every quoted field that holds the separator is logged, once per call per such
                 ' field.
                 drarotixLogAdd("error csv-sep: " & unQuote & " <---- " & cadena)
@@ -868,13 +856,7 @@ ManageError:
         Loop
         '
         drarotixArray = Split(NuevaCadena, separador)
-        Dim nElementos As Integer = drarotixArray.Length
-        If quote Then
-            For x = 1 To nElementos
-                If InStr(drarotixArray(x - 1), Coma) <> 0 Then Coma = Coma
-            Next
-        End If
-        Return nElementos
+        Return drarotixArray.Length
     End Function
 
     'vs-awk'
@@ -970,7 +952,6 @@ ManageError:
         Dim t As String
         t0 = Now
         '
-        esteModulo2 = "exe2-b1"
         esteModulo2 = "exe2-1"
         infoLabel.Text = "wait " & titulo & "..."
 
@@ -986,7 +967,6 @@ ManageError:
 
         p = Process.Start(psi)
         '
-        esteModulo2 = "exe2-6"
         esteModulo2 = "exe2-6a"
         ' Waits for the process only when UseShellExecute is False. Otherwise the time measured
         ' covers only the launch.
@@ -1053,16 +1033,12 @@ ManageError:
             cadenaLog = Replace(cadenaLog, vbLf, " - ")
             If cadenaLog = vbNullString Then cadenaLog = ""
             '
-            Dim intentos As Boolean = False
-
             Static tope As UInteger
             tope += 1
             Do
                 Dim fichero As Integer
                 fichero = FreeFile()
-                Dim cad As String
                 If Not IO.File.Exists(fileLog) Then
-                    cad = "no existe " & fileLog
                     salida = True
                 End If
                 FileOpen(fichero, fileLog, OpenMode.Append)
