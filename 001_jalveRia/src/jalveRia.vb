@@ -107,7 +107,6 @@ Module jalveRia
 
     Public Sub Main()
         ' REVISAR DEBUG
-        Dim NameMain As String = New StackFrame().GetMethod().Name
         Dim strWindowsVersion As String = Environment.OSVersion.ToString()
         ' Revisar variables 230424
         pgmVersion = Application.ProductVersion
@@ -217,7 +216,6 @@ MalMain:
     Public Sub Prueba()
         ' Crear documento (word) 'Hello World!'
         ' GemBox.Document library
-        Dim NameMain As String = New StackFrame().GetMethod().Name
         numFile += 1
         Dim path As String = AddBarra(Environ("temp")) + "jalveRia-HelloWorld-" & GetFH("dt-") & "-" & numFile & ".docx"
 
@@ -254,14 +252,9 @@ MalMain:
             FileLog = AddBarra(Environ("TEMP")) _
                 & My.Application.Info.AssemblyName & "-" & year & ".Log.txt"
         End If
-        Dim lsLast As String ' REVISAR DEBUG
-        sLog = Replace(sLog, vbLf, " - ")
         sLog = Replace(sLog, vbLf, " - ")
 
         contar += 1
-        If Not File.Exists(FileLog) Then
-            lsLast = "no existe " & FileLog
-        End If
         Using w As StreamWriter = File.AppendText(FileLog)
             w.WriteLine(DateTime.Now.ToString("ddMM HH:mm:ss") & " " & sLog)
             w.Close()
@@ -367,7 +360,6 @@ Salir:
             fFormat = fldFormat(con33)
             fIdReg = fldIdReg(con33)    ' revisar x validar prioridades (a calcular bien)
             If fIdReg <> "" Then ' si no blanco
-                Dim cc As String = IdRegEste
                 If fIdReg <> IdRegEste Then  ' si aun no tengo var...
                     ' no trataba este cpo 
                     Continue For
@@ -744,13 +736,12 @@ Salir:
                             If LCase(p5) = "duplex0" _
                                 Or LCase(p5) = "duplex1" Then sAcct = 1
                             ' lancar script antes y cirra foccussl no
-                            Dim aaa As Long = Shell("drarotixDuplex.exe " & Format(sAcct, "0") _
+                            Shell("drarotixDuplex.exe " & Format(sAcct, "0") _
                                                  & "," & nPrinter, AppWinStyle.MaximizedFocus)
                             Call Sleep(50)
                         End If
                         If nPrinter <> "" Then
                             '-------FIN  para Printer en ImpresorClick
-                            lsErr = "Word-Print-3C   ..." & nPrinter
                             lsErr = "Word-Print-3D"
                         End If
                     End If ' no pdf directamente
@@ -931,10 +922,8 @@ Salir:
                                 End If
                             End If
                             '
-                            If True Then
-                                Sl_pathNew = CambiaVariable(Sl_pathNew)
-                                Sl_fileNew = CambiaVariable(Sl_fileNew)
-                            End If
+                            Sl_pathNew = CambiaVariable(Sl_pathNew)
+                            Sl_fileNew = CambiaVariable(Sl_fileNew)
                             Dim ext As String
                             ext = GetSoloExt(Sl_fileNew).Trim.ToLower
                             If ext = "" Then
@@ -960,7 +949,6 @@ Salir:
                             Call Sleep(10)
                         End If
                         ' modo cerrar ?????
-                        lsErr = "Word-close"
                         lsErr = "Word-close-S"
                         If noPV = "no" Then
                             ' REVISAR apiWord.ini cierre excel si no visible 
@@ -1021,10 +1009,8 @@ Salir:
                         pagCtr = pagCtr + 1  ' antiloop
                         lsErr = "Word-Open " & docbase
                         gbDocument = GemBox.Document.DocumentModel.Load(docbase)
-                        Dim numDocs As Integer = gbDocument.Sections.Count
                         '_______________________________________
                         docSolo = GetSoloFile(docbase)
-                        lsErr = "Word-Open/Activa " & docSolo
                         '_______________________________________
                         lsErr = "Word-Open-2"
                         If nPrinter <> "" Then
@@ -1133,7 +1119,7 @@ Salir:
         End If
         Call Sleep(10)
         If sDuplex > 0 Then
-            Dim aaa As Long = Shell("drarotixDuplex.exe " & Format(sDuplex, "0") _
+            Shell("drarotixDuplex.exe " & Format(sDuplex, "0") _
                                  & "," & nPrinter, AppWinStyle.NormalFocus)
             Call Sleep(50)
         End If
@@ -1168,8 +1154,6 @@ MalUW:
             drarotixLogAdd(lsMsg, "")
             MsgBox(lsMsg, MsgBoxStyle.Critical)
         Else
-            Dim name1 As String
-            name1 = Mid(name, 1, p1 - 1)
             temp = Mid(name, p1 + 1, Len(name) - p1 - 1)
         End If
         GetVirtual = temp
@@ -1178,90 +1162,76 @@ MalUW:
     Public Function CambiaVariable(ByVal vlinea As String) As String
         ' v = CambiaVariable(v)
 
-        Dim x As String
         Dim v_calor As String
         Dim v_dif As Integer
         v_dif = InStr(1, vlinea, "&&DT&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("dt")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&D_T&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("d_t")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 7)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 7)
         End If
         v_dif = InStr(1, vlinea, "&&D-T&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("d-t")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 7)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 7)
         End If
         v_dif = InStr(1, vlinea, "&&D6&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("y6")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&D8&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("y8")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&MD&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("md")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&YM&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("ym")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&T6&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = GetFH("t6")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         ' tts windows
         v_dif = InStr(1, vlinea, "&&DO&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments)
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&DC&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\drarotix")
             If Not Directory.Exists(v_calor) Then
                 System.IO.Directory.CreateDirectory(v_calor)
             End If
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&TM&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.Temp)
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&PC&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = Environ("computername")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&US&&", vbTextCompare)
         If v_dif > 0 Then
-            x = vlinea
             v_calor = Environ("username")
-            vlinea = Mid(x, 1, v_dif - 1) & v_calor & Mid(x, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
         End If
         CambiaVariable = vlinea
     End Function
