@@ -345,20 +345,20 @@ Salir:
         If espac = "0" Then
         End If
 
-        Dim con33, fPag, fLin1, fLin2, fPos As Integer
+        Dim nf, fPag, fLin1, fLin2, fPos As Integer
         Dim fOff As Integer
         Dim fName, fRC, fFormat, fIdReg As String
         Dim temp As String
-        For con33 = 1 To numFld
-            fPag = fldPage(con33)
-            fLin1 = fldLin1(con33)
-            fLin2 = fldLin2(con33)
-            fPos = fldPos(con33)
-            fOff = fldOff(con33)
-            fName = fldName(con33)
-            fRC = fldRC(con33)
-            fFormat = fldFormat(con33)
-            fIdReg = fldIdReg(con33)    ' revisar x validar prioridades (a calcular bien)
+        For nf = 1 To numFld
+            fPag = fldPage(nf)
+            fLin1 = fldLin1(nf)
+            fLin2 = fldLin2(nf)
+            fPos = fldPos(nf)
+            fOff = fldOff(nf)
+            fName = fldName(nf)
+            fRC = fldRC(nf)
+            fFormat = fldFormat(nf)
+            fIdReg = fldIdReg(nf)    ' revisar x validar prioridades (a calcular bien)
             If fIdReg <> "" Then ' si no blanco
                 If fIdReg <> IdRegEste Then  ' si aun no tengo var...
                     ' no trataba este cpo 
@@ -390,13 +390,13 @@ Salir:
                             Call AjustarDato(temp, fFormat, "DET")
                             ' solo en MAIN BODY (0) me imprime en el Word, 
                             ' los otros no?
-                            Call AddExcelScript("Move", fRC, fFormat, temp, con33)
+                            Call AddExcelScript("Move", fRC, fFormat, temp, nf)
                         End If
                         ' validar si posible para ondernar mas los FAX0 ... simplificables...
-                        If LCase(fldName(con33)) = "fax0" Then
+                        If LCase(fldName(nf)) = "fax0" Then
                             ' hace falta los if: esto es para las columnas 
                         End If
-                        fldValor(con33) = temp
+                        fldValor(nf) = temp
                     End If
                 End If
             End If
@@ -1162,76 +1162,76 @@ MalUW:
     Public Function CambiaVariable(ByVal vlinea As String) As String
         ' v = CambiaVariable(v)
 
-        Dim v_calor As String
+        Dim v_valor As String
         Dim v_dif As Integer
         v_dif = InStr(1, vlinea, "&&DT&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("dt")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("dt")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&D_T&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("d_t")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 7)
+            v_valor = GetFH("d_t")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 7)
         End If
         v_dif = InStr(1, vlinea, "&&D-T&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("d-t")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 7)
+            v_valor = GetFH("d-t")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 7)
         End If
         v_dif = InStr(1, vlinea, "&&D6&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("y6")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("y6")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&D8&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("y8")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("y8")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&MD&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("md")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("md")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&YM&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("ym")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("ym")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&T6&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = GetFH("t6")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = GetFH("t6")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         ' tts windows
         v_dif = InStr(1, vlinea, "&&DO&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments)
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&DC&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\drarotix")
-            If Not Directory.Exists(v_calor) Then
-                System.IO.Directory.CreateDirectory(v_calor)
+            v_valor = AddBarra(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\drarotix")
+            If Not Directory.Exists(v_valor) Then
+                System.IO.Directory.CreateDirectory(v_valor)
             End If
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&TM&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = AddBarra(My.Computer.FileSystem.SpecialDirectories.Temp)
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = AddBarra(My.Computer.FileSystem.SpecialDirectories.Temp)
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&PC&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = Environ("computername")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = Environ("computername")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         v_dif = InStr(1, vlinea, "&&US&&", vbTextCompare)
         If v_dif > 0 Then
-            v_calor = Environ("username")
-            vlinea = Mid(vlinea, 1, v_dif - 1) & v_calor & Mid(vlinea, v_dif + 6)
+            v_valor = Environ("username")
+            vlinea = Mid(vlinea, 1, v_dif - 1) & v_valor & Mid(vlinea, v_dif + 6)
         End If
         CambiaVariable = vlinea
     End Function
