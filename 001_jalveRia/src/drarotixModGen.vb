@@ -172,7 +172,7 @@ Module drarotixModGen
             PrintLine(iNumFile, tit)
             PrintLine(iNumFile, "")
             For ni As Integer = 0 To lineas.Count - 1 'partimos en ventanas de linea
-                PrintLine(iNumFile, lineas(ni).ToString)
+                PrintLine(iNumFile, lineas(ni))
             Next
             FileClose(iNumFile)
             Sleep(50)
@@ -561,7 +561,7 @@ MyError:
 
             Try
                 For Each subdir As String In .GetDirectories(dir)
-                    resultlist = TreeList(subdir.ToString, resultlist)
+                    resultlist = TreeList(subdir, resultlist)
                 Next
             Catch ex As Exception
             End Try
@@ -1020,8 +1020,8 @@ loop1:
             ' Returns the first installed printer whose name contains quePrinter, compared
             ' case-insensitively. A nonzero position from InStr counts as True.
             For Each printername In System.Drawing.Printing.PrinterSettings.InstalledPrinters()
-                If InStr(1, printername.ToString, quePrinter, CompareMethod.Text) Then
-                    Return printername.ToString
+                If InStr(1, printername, quePrinter, CompareMethod.Text) Then
+                    Return printername
                 End If
 
             Next

@@ -169,7 +169,7 @@ Module drarotixModGen
             PrintLine(ff, titulo)
             PrintLine(ff, "")
             For x = 0 To lineas.Count - 1
-                PrintLine(ff, lineas(x).ToString)
+                PrintLine(ff, lineas(x))
             Next
             FileClose(ff)
             Sleep(50)
@@ -585,8 +585,8 @@ ManageError:
 
         Try
             ' call recursively for each subfolder
-            For Each folder As Object In fol.GetDirectories(dir)
-                resultlist = TreeList(folder.ToString, resultlist)
+            For Each folder As String In fol.GetDirectories(dir)
+                resultlist = TreeList(folder, resultlist)
             Next
         Catch ex As Exception
         End Try
@@ -1116,7 +1116,7 @@ ManageError:
         For Each printer As String In System.Drawing.Printing.PrinterSettings.InstalledPrinters
             ' The first installed printer whose name contains quePrinter, in any case, is
             ' returned. With no match it returns "".
-            If InStr(1, printer.ToString, quePrinter, CompareMethod.Text) <> 0 Then Return printer.ToString
+            If InStr(1, printer, quePrinter, CompareMethod.Text) <> 0 Then Return printer
         Next
         Return ret
     End Function
