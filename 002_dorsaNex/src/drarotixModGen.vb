@@ -1129,9 +1129,11 @@ ManageError:
         GetIniFile = ""
         If FileCorto.Trim = "" Then Exit Function
         GetIniFile = AddBarra(Environ("appdata")) & "drarotix\" & FileCorto.Trim & ".ini"
-        ' The profile API does not create folders.
-        IO.Directory.CreateDirectory(GetSoloDir(GetIniFile))
-        If Not ExisteFile(GetIniFile) Then WriteIni(GetIniFile, "create", "CrtDate", GetFH)
+        If Not ExisteFile(GetIniFile) Then
+            ' The profile API does not create folders.
+            IO.Directory.CreateDirectory(GetSoloDir(GetIniFile))
+            WriteIni(GetIniFile, "create", "CrtDate", GetFH)
+        End If
     End Function
 
     Public Function isWindowsAdministrator() As Boolean
